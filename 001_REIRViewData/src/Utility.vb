@@ -75,8 +75,16 @@ Friend Module Utility
         Return dateToCheck < rangeStart Or dateToCheck > rangeEnd
     End Function
 
+    ''' <summary>
+    ''' header is Nothing when the header line broke after its date and was kept as a malformed
+    ''' row. Only the date is written then.
+    ''' </summary>
     Public Sub GetHeaderInfo(ByVal header As Header, ByRef sb As System.Text.StringBuilder)
         sb.AppendLine(Today.ToShortDateString())
+        If header Is Nothing Then
+            sb.AppendLine()
+            Return
+        End If
         sb.AppendLine(String.Format("File: {0}", header.FilePath))
         sb.AppendLine(String.Format("License No: {0}", header.PrimaryLicense))
         sb.AppendLine(String.Format("Licensee Name: {0}", header.LicenseeName))

@@ -252,8 +252,9 @@ Public Class MainWindowVM
             ' validate requested file
             Dim sf As SubmittedFile = FileReader.ReadFile(SubmittedFilePath)
 
-            ' check that file indicator matches user indication
-            If Me.IsRev3 <> sf.Header.IsRevision3 Then Throw New HeaderFormattingException("The version number of the file you selected does not match the version number you indicated. REIRView cannot continue.")
+            ' check that file indicator matches user indication (skipped when the header broke
+            ' after its date, since Header is then Nothing and the reports list the bad line)
+            If Me.IsRev3 <> sf.Header?.IsRevision3 Then Throw New HeaderFormattingException("The version number of the file you selected does not match the version number you indicated. REIRView cannot continue.")
 
             ' write new file outputs (overwrites existing)
             DistributionFileWriter.WriteDistributionFile(sf, DistFilePath)

@@ -145,7 +145,7 @@ Namespace FileIO
                 sb.AppendLine("or appear to be invalid that the licensee should address prior to submittal.  ")
                 sb.AppendLine()
                 ' The per-category breakdown appears only when the caution note is shown.
-                FileIO.Utility.GetErrorCountInfo(submitted, sb)
+                Utility.GetErrorCountInfo(submitted, sb)
             End If
 
             ' StreamWriter(path) creates or overwrites the file, using UTF-8 encoding.

@@ -25,10 +25,9 @@ Namespace FileIO
             'Filestream, charbuffer, and stringholder declarations
             Using r As New IO.StreamReader(filePath, Text.Encoding.Default)
 
-                ' ReadLine returns Nothing for an empty file. StringReader rejects Nothing before
-                ' GetHeader reaches its Try, so an empty file surfaces as ArgumentNullException
-                ' rather than HeaderFormattingException.
-                Dim firstLine As String = r.ReadLine
+                ' ReadLine returns Nothing for an empty file. It is read as an empty header line,
+                ' so an empty file surfaces as HeaderFormattingException like any unreadable header.
+                Dim firstLine As String = If(r.ReadLine, String.Empty)
                 ' The result is either a Header or a MalformedRow. GetHeader turns any
                 ' ApplicationException into a MalformedRow instead of letting it escape.
                 Dim header As DataRowBase = GetHeader(firstLine, filePath)
