@@ -6,12 +6,10 @@ Namespace Validation
 Public MustInherit Class EntityBase
 
     Private _errorsForEntity As New List(Of CustomValidatorAttribute)
-    Private _validator As EntityValidator
 
     Public ReadOnly Property Validator() As EntityValidator
         Get
-            If _validator Is Nothing Then _validator = New EntityValidator(Me)
-            Return _validator
+            Return New EntityValidator(Me)
         End Get
     End Property
 
