@@ -60,9 +60,11 @@ Friend Module DatFile
     ''' </summary>
     Public Function Reports(showRedactedPII As Boolean, ParamArray lines() As String) As String()
         Dim path As String = Write(lines)
+        Dim dstPath As String = IO.Path.ChangeExtension(path, ".dst")
+        Dim errPath As String = IO.Path.ChangeExtension(path, ".err")
         Dim submitted As SubmittedFile = FileReader.ReadFile(path)
-        DistributionFileWriter.WriteDistributionFile(submitted, IO.Path.ChangeExtension(path, ".dst"))
-        ErrorFileWriter.WriteErrorFile(submitted, IO.Path.ChangeExtension(path, ".err"), showRedactedPII)
-        Return {File.ReadAllText(IO.Path.ChangeExtension(path, ".dst")), File.ReadAllText(IO.Path.ChangeExtension(path, ".err"))}
+        DistributionFileWriter.WriteDistributionFile(submitted, dstPath)
+        ErrorFileWriter.WriteErrorFile(submitted, errPath, showRedactedPII)
+        Return {File.ReadAllText(dstPath), File.ReadAllText(errPath)}
     End Function
 End Module
