@@ -26,8 +26,9 @@ Public Class Form5Record_Comment
         End Get
     End Property
     Private Sub ValidateComment_ASCII(ByVal sender As Object, ByVal e As Validation.CustomValidationEventArgs)
-        ' ASCII characters only
-        Dim result As Boolean = Comment.All(Function(c) Asc(c) <= 127)
+        ' ASCII characters only. AscW reads the Unicode code point; Asc would map a letter outside
+        ' the ANSI code page to "?" or a negative value and let it pass.
+        Dim result As Boolean = Comment.All(Function(c) AscW(c) <= 127)
         If Not result Then
             e.ErrorMessage = "Comments field may only contain ASCII characters"
             e.LineNumber = LineNumber
@@ -35,7 +36,7 @@ Public Class Form5Record_Comment
             ' index of the first non-ASCII character is added, so "ab" followed by an accented
             ' letter gives 43 + 2 = 45.
             Dim cn As Integer = sender.CharNumber
-            Dim nonAsciiChar As Char = Comment.First(Function(c) Asc(c) > 127)
+            Dim nonAsciiChar As Char = Comment.First(Function(c) AscW(c) > 127)
             If nonAsciiChar <> ControlChars.NullChar Then
                 cn += Comment.IndexOf(nonAsciiChar)
             End If

@@ -321,8 +321,8 @@ Public Class Form5Record_Dose
                 If DOB_Date <= Me.MonitoringEndDate Then
                     ' When start is on or before end, the age at start never exceeds the age at
                     ' end, so ageAtStart decides the result. The age at end matters only when the
-                    ' dates are reversed.
-                    If (ageAtEnd < 18) Or (ageAtStart < 18) Then
+                    ' dates are reversed or the start date is missing.
+                    If (ageAtEnd < 18) Or (ageAtStart < 18 And Me.MonitoringStartDate > DTM_MIN_VALUE) Then
                         With e
                             .IsValid = False
                             .LineNumber = LineNumber

@@ -175,8 +175,9 @@ Public Class Form5Record_Intake
         Dim dose As Decimal = 0D
         ' NumberStyles.Float with en-US accepts a sign, a decimal point, an exponent and
         ' surrounding whitespace, but no thousands separator. "1.5E-3" passes, "1,000" fails, and
-        ' "0" or "-2" fail the positive check.
-        Dim result As Boolean = Double.TryParse(Intake, NumberStyles.Float, New CultureInfo("en-US"), dose) AndAlso dose > 0D
+        ' "0" or "-2" fail the positive check. Parsing straight to Decimal makes a value beyond its
+        ' range, such as "1E30", fail too instead of overflowing.
+        Dim result As Boolean = Decimal.TryParse(Intake, NumberStyles.Float, New CultureInfo("en-US"), dose) AndAlso dose > 0D
         If Not result Then
             e.LineNumber = LineNumber
             e.ErrorMessage = "Intake does not appear to be a valid number"

@@ -205,7 +205,7 @@ Public Class Header
         End Get
     End Property
     Private Sub ValidatePhoneNumber(sender As Object, e As Validation.CustomValidationEventArgs)
-        If Not Regex.IsMatch(PhoneNumber, "^[0-9()-/]+$") Then
+        If Not Regex.IsMatch(PhoneNumber, "^[0-9()/-]+$") Then
             e.IsValid = False
             e.LineNumber = 1
             e.ErrorMessage = "Phone number contains invalid characters"

@@ -226,14 +226,14 @@ Public Class SubmittedFile
                     Dim ms2 As Date = DirectCast(duplicateRecords.Item(j), Form5Record_Dose).MonitoringStartDate
                     Dim me2 As Date = DirectCast(duplicateRecords.Item(j), Form5Record_Dose).MonitoringEndDate
                     Dim solarTrans_me2 As Date = DateAdd(DateInterval.Day, 1, me2)
-                    ' Adding a day to each end date widens the overlap test, so periods sharing a
-                    ' boundary day also match. For whole dates, 2012-01-01 to 2012-06-30 paired
-                    ' with a period starting 2012-06-30 is flagged. One starting 2012-07-01 is
-                    ' not, because 2012-07-01 > 2012-07-01 is false.
-                    Dim contiguousMonitoringDates As Boolean = (ms1 < solarTrans_me2 And solarTrans_me1 > ms2)
-                    ' Excludes pairs that strictly overlap, since
+                    ' Periods include both their days. Adding a day to each end date widens the
+                    ' overlap test, so a period starting the day after the other ends also
+                    ' matches: 2012-01-01 to 2012-06-30 paired with a period starting 2012-07-01
+                    ' is flagged.
+                    Dim contiguousMonitoringDates As Boolean = (ms1 <= solarTrans_me2 And solarTrans_me1 >= ms2)
+                    ' Excludes pairs that overlap, even by one shared day, since
                     ' ValidateForm5Record_MultipleDosesOverlap reports those.
-                    Dim notOverlappingMonitoringDates As Boolean = Not (ms1 < me2 And me1 > ms2)
+                    Dim notOverlappingMonitoringDates As Boolean = Not (ms1 <= me2 And me1 >= ms2)
                     invalidRecords = (sameIdentifiers) AndAlso (contiguousMonitoringDates) AndAlso (notOverlappingMonitoringDates)
                     If invalidRecords Then
                         lineNumber = duplicateRecords.Item(i).LineNumber
@@ -297,10 +297,10 @@ Public Class SubmittedFile
                     Dim me1 As Date = DirectCast(duplicateRecords.Item(i), Form5Record_Dose).MonitoringEndDate
                     Dim ms2 As Date = DirectCast(duplicateRecords.Item(j), Form5Record_Dose).MonitoringStartDate
                     Dim me2 As Date = DirectCast(duplicateRecords.Item(j), Form5Record_Dose).MonitoringEndDate
-                    ' Strict comparisons mean periods touching only at one boundary day do not
-                    ' count as overlapping. 2012-01-01 to 2012-06-30 overlaps 2012-06-01 to
-                    ' 2012-12-31 but not 2012-06-30 to 2012-12-31.
-                    Dim overlappingMonitoringDates As Boolean = (ms1 < me2) And (me1 > ms2)
+                    ' Periods include both their days, so one shared day is an overlap.
+                    ' 2012-01-01 to 2012-06-30 overlaps 2012-06-30 to 2012-12-31 but not
+                    ' 2012-07-01 to 2012-12-31.
+                    Dim overlappingMonitoringDates As Boolean = (ms1 <= me2) And (me1 >= ms2)
                     invalidRecords = (sameIdentifiers) AndAlso (overlappingMonitoringDates)
                     If invalidRecords Then
                         lineNumber = duplicateRecords.Item(i).LineNumber

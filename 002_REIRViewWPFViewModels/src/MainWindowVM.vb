@@ -236,7 +236,7 @@ Public Class MainWindowVM
         ' show Wait cursor
         Mouse.SetCursor(Cursors.Wait)
 
-        ' Only the three exception types below are caught and reported. Any other exception
+        ' Only the four exception types below are caught and reported. Any other exception
         ' propagates. The Finally restores the cursor even on the early Return.
         Try
             ' UI should have verified file existence or prevented this code from being called
@@ -270,6 +270,10 @@ Public Class MainWindowVM
 
         Catch exYear As MonitoringYearException
             MessageBox.Show(exYear.Message, "REIRView: Invalid Monitoring Year(s)", MessageBoxButton.OK, MessageBoxImage.Hand)
+
+        Catch exIO As IOException
+            ' The input file or an earlier report is open in another program.
+            MessageBox.Show(exIO.Message, "REIRView: File in Use", MessageBoxButton.OK, MessageBoxImage.Hand)
 
         Finally
             ' return the cursor to arrow

@@ -37,8 +37,8 @@ Friend Module DatFile
         Return line
     End Function
 
-    Public Function Intake(id As String) As String
-        Return Record("I", id, License) & Pad("H-3", 9) & Pad("D", 1) & Pad("H", 1) & Pad("1.5", 10)
+    Public Function Intake(id As String, Optional amount As String = "1.5") As String
+        Return Record("I", id, License) & Pad("H-3", 9) & Pad("D", 1) & Pad("H", 1) & Pad(amount, 10)
     End Function
 
     Public Function Comment(id As String, text As String) As String

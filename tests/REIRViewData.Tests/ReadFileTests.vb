@@ -6,14 +6,14 @@ Public Class ReadFileTests
 
     <Fact>
     Public Sub ReadsRevision3File()
-        Dim file As SubmittedFile = Read(Header(), Dose("123456789"), Intake("223456789"), Comment("123456789", "Left in June"))
+        Dim file As SubmittedFile = Read(Header() & "AB1", Dose("123456789"), Intake("223456789"), Comment("123456789", "Left in June"))
 
         Assert.True(file.Header.IsRevision3)
         Assert.Equal("LIC-001", file.Header.PrimaryLicense)
         Assert.Equal("20260110", file.Header.PreparationDate)
         Assert.Equal("Acme Radiography Inc", file.Header.LicenseeName)
         Assert.Equal("(555)123-4567", file.Header.PhoneNumber)
-        Assert.Equal({"LIC-002"}, file.Header.OtherLicenses)
+        Assert.Equal({"LIC-002", "AB1"}, file.Header.OtherLicenses)
         Assert.Equal({"D", "I", "C"}, file.Form5Records.Select(Function(r) r.RecordType))
         Dim doseRecord = DirectCast(file.Form5Records(0), Form5Record_Dose)
         Assert.Equal({"Public", "20250101", "20251231", "0.250", "0.200", "0.300", "0.400", "0.250"}, {doseRecord.LastName, doseRecord.MonitoringStart, doseRecord.MonitoringEnd, doseRecord.EDEX, doseRecord.DDE, doseRecord.LDE, doseRecord.SDE_WB, doseRecord.TEDE})

@@ -18,12 +18,22 @@ Public Class RuleTests
     End Sub
 
     <Fact>
+    Public Sub OutOfRangeIntakeAndNonAsciiCommentAreWarnings()
+        Dim file As SubmittedFile = Read(Header(), Intake("123456789", "1E30"), Comment("123456789", "Left in αugust"))
+
+        Assert.Equal({"ValidateIntake_PositiveNumber"}, Failed(file.Form5Records(0)))
+        Assert.Equal({"ValidateComment_ASCII"}, Failed(file.Form5Records(1)))
+    End Sub
+
+    <Fact>
     Public Sub PeriodsOfOnePersonMayNotOverlapOrTouch()
         Dim overlapping As SubmittedFile = Read(Header(), Dose("123456789", finish:="20250731"), Dose("123456789", start:="20250601"))
-        Dim touching As SubmittedFile = Read(Header(), Dose("123456789", finish:="20250630"), Dose("123456789", start:="20250630"))
+        Dim sharingADay As SubmittedFile = Read(Header(), Dose("123456789", finish:="20250630"), Dose("123456789", start:="20250630"))
+        Dim touching As SubmittedFile = Read(Header(), Dose("123456789", finish:="20250630"), Dose("123456789", start:="20250701"))
         Dim apart As SubmittedFile = Read(Header(), Dose("123456789", finish:="20250630"), Dose("223456789", start:="20250601"))
 
         Assert.Equal({"ValidateForm5Record_MultipleDosesOverlap"}, Failed(overlapping))
+        Assert.Equal({"ValidateForm5Record_MultipleDosesOverlap"}, Failed(sharingADay))
         Assert.Equal({"ValidateForm5Record_MultipleDosesContiguous"}, Failed(touching))
         Assert.Empty(Failed(apart))
     End Sub

@@ -218,6 +218,9 @@ Namespace FileIO
                         malformedfieldstartindex += 14
                         malformedfieldmessage = "License numbers must be between 3 and 13 characters long"
 
+                        ' A license cut short by the end of the line fills only part of the
+                        ' buffer, so it is cleared first to drop the previous license's characters.
+                        Array.Clear(otherLicenseNumber, 0, otherLicenseNumber.Length)
                         strReader.Read(otherLicenseNumber, 0, 13)
 
                         'Determine if this is an extra space between records or some other whitespace
