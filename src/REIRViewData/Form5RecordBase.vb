@@ -66,7 +66,7 @@ Public MustInherit Class Form5RecordBase
         ' least one character.
         If Not Regex.IsMatch(_employeeID, "^[A-Za-z0-9]+$") Then
             e.IsValid = False
-            e.ErrorMessage = "Employee ID must be alpha-numeric"
+            e.ErrorMessage = ERR_MSG_EMPID
             e.LineNumber = Me.LineNumber
             e.PII = Me.EmployeeID
             e.PII_Type = Me.ID_Type
@@ -84,7 +84,7 @@ Public MustInherit Class Form5RecordBase
         ' Bounds are inclusive, so 3 to 12 characters pass.
         If _employeeID.Length < 3 OrElse _employeeID.Length > 12 Then
             e.IsValid = False
-            e.ErrorMessage = "Employee ID must be between 3 and 12 characters long"
+            e.ErrorMessage = ERR_MSG_EMPID_LENGTH
             e.LineNumber = Me.LineNumber
             e.PII = Me.EmployeeID
             e.PII_Type = Me.ID_Type
@@ -102,7 +102,7 @@ Public MustInherit Class Form5RecordBase
         If ID_Type = "CSI" AndAlso (_employeeID.Length <> 9 OrElse Not Utility.ContainsOnlyNumbers(_employeeID)) Then
             e.IsValid = False
             e.LineNumber = Me.LineNumber
-            e.ErrorMessage = "CSI must contain 9 numeric characters"
+            e.ErrorMessage = ERR_MSG_EMPID_CSI
             e.PII = Me.EmployeeID
             e.PII_Type = Me.ID_Type
             If TypeOf Me Is Form5Record_Dose Then
@@ -119,7 +119,7 @@ Public MustInherit Class Form5RecordBase
         If ID_Type = "SSN" AndAlso (_employeeID.Length <> 9 OrElse Not Utility.ContainsOnlyNumbers(_employeeID)) Then
             e.IsValid = False
             e.LineNumber = Me.LineNumber
-            e.ErrorMessage = "SSN must contain 9 numeric characters"
+            e.ErrorMessage = ERR_MSG_EMPID_SSN
             e.PII = Me.EmployeeID
             e.PII_Type = Me.ID_Type
             If TypeOf Me Is Form5Record_Dose Then
@@ -144,7 +144,7 @@ Public MustInherit Class Form5RecordBase
                 e.IsValid = False
                 e.CharNumber = charNum
                 e.LineNumber = Me.LineNumber
-                e.ErrorMessage = "Invalid SSN: first 3 characters may not all be zeros."
+                e.ErrorMessage = ERR_MSG_EMPID_SSN_F3
                 e.PII = Me.EmployeeID
                 e.PII_Type = Me.ID_Type
                 If TypeOf Me Is Form5Record_Dose Then
@@ -169,7 +169,7 @@ Public MustInherit Class Form5RecordBase
                 e.IsValid = False
                 e.CharNumber = charNum + 3
                 e.LineNumber = Me.LineNumber
-                e.ErrorMessage = "Invalid SSN: middle 2 characters may not both be zeros."
+                e.ErrorMessage = ERR_MSG_EMPID_SSN_M2
                 e.PII = Me.EmployeeID
                 e.PII_Type = Me.ID_Type
                 If TypeOf Me Is Form5Record_Dose Then
@@ -192,7 +192,7 @@ Public MustInherit Class Form5RecordBase
                 e.IsValid = False
                 e.CharNumber = charNum + 5
                 e.LineNumber = Me.LineNumber
-                e.ErrorMessage = "Invalid SSN: last 4 characters may not all be zeros."
+                e.ErrorMessage = ERR_MSG_EMPID_SSN_L4
                 e.PII = Me.EmployeeID
                 e.PII_Type = Me.ID_Type
                 If TypeOf Me Is Form5Record_Dose Then
@@ -218,7 +218,7 @@ Public MustInherit Class Form5RecordBase
             And _idType <> "WPN" And _idType <> "IND" And _idType <> "PAD" And _idType <> "OTH" Then
             e.IsValid = False
             e.LineNumber = Me.LineNumber
-            e.ErrorMessage = "ID Type must be one of of 'SSN', 'PPN', 'CSI', 'WPN', 'IND', 'PAD' or 'OTH'"
+            e.ErrorMessage = ERR_MSG_IDTYPE
             e.PII = Me.EmployeeID
             e.PII_Type = Me.ID_Type
             If TypeOf Me Is Form5Record_Dose Then
@@ -239,7 +239,7 @@ Public MustInherit Class Form5RecordBase
     End Property
     Private Sub ValidatePrimaryLicense(sender As Object, e As Validation.CustomValidationEventArgs)
         If Not Regex.IsMatch(_primaryLicense, "^[A-Za-z0-9-]+$") Then
-            e.ErrorMessage = "License numbers may only contain numbers, letters A through Z or hyphen"
+            e.ErrorMessage = ERR_MSG_LICENSE
             e.LineNumber = Me.LineNumber
             e.IsValid = False
             e.PII = Me.EmployeeID
@@ -254,7 +254,7 @@ Public MustInherit Class Form5RecordBase
     End Sub
     Private Sub ValidatePrimaryLicense_Length(sender As Object, e As Validation.CustomValidationEventArgs)
         If _primaryLicense.Length < 3 OrElse _primaryLicense.Length > 13 Then
-            e.ErrorMessage = "License numbers must be between 3 and 13 characters long"
+            e.ErrorMessage = ERR_MSG_LICENSE_LENGTH
             e.LineNumber = Me.LineNumber
             e.IsValid = False
             e.PII = Me.EmployeeID
@@ -294,7 +294,7 @@ Public MustInherit Class Form5RecordBase
         If PrepDateAsDate = Utility.DTM_MIN_VALUE Then
             e.IsValid = False
             e.LineNumber = Me.LineNumber
-            e.ErrorMessage = "Preparation Date is not a valid date in format YYYYMMDD"
+            e.ErrorMessage = ERR_MSG_PREP_DATE
             e.PII = Me.EmployeeID
             e.PII_Type = Me.ID_Type
             If TypeOf Me Is Form5Record_Dose Then
@@ -311,7 +311,7 @@ Public MustInherit Class Form5RecordBase
         If PrepDateAsDate > Utility.DTM_MIN_VALUE AndAlso PrepDateAsDate > Today Then
             e.IsValid = False
             e.LineNumber = Me.LineNumber
-            e.ErrorMessage = "Preparation Date cannot fall after today's date"
+            e.ErrorMessage = ERR_MSG_PREP_DATE_TODAY
             e.PII = Me.EmployeeID
             e.PII_Type = Me.ID_Type
             If TypeOf Me Is Form5Record_Dose Then
@@ -327,7 +327,7 @@ Public MustInherit Class Form5RecordBase
         If PrepDateAsDate > Utility.DTM_MIN_VALUE AndAlso PrepDateAsDate.Year < 1900 Then
             e.IsValid = False
             e.LineNumber = Me.LineNumber
-            e.ErrorMessage = "Dates before 1900 are likely not accurate"
+            e.ErrorMessage = ERR_MSG_DATE_1900
             e.PII = Me.EmployeeID
             e.PII_Type = Me.ID_Type
             If TypeOf Me Is Form5Record_Dose Then

@@ -30,7 +30,7 @@ Public Class Form5Record_Comment
         ' the ANSI code page to "?" or a negative value and let it pass.
         Dim result As Boolean = Comment.All(Function(c) AscW(c) <= 127)
         If Not result Then
-            e.ErrorMessage = "Comments field may only contain ASCII characters"
+            e.ErrorMessage = ERR_MSG_COMMENT_ASCII
             e.LineNumber = LineNumber
             ' sender is this attribute, whose CharNumber was just reset to its default of 43. The
             ' index of the first non-ASCII character is added, so "ab" followed by an accented

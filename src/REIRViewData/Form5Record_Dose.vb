@@ -127,7 +127,7 @@ Public Class Form5Record_Dose
             With e
                 .IsValid = False
                 .LineNumber = LineNumber
-                .ErrorMessage = "FirstName must be between 1 and 25 characters in length"
+                .ErrorMessage = ERR_MSG_FNAME
                 .PII = EmployeeID
                 .PII_Type = ID_Type
                 .FirstName = FirstName
@@ -145,7 +145,7 @@ Public Class Form5Record_Dose
             With e
                 .IsValid = False
                 .LineNumber = LineNumber
-                .ErrorMessage = "Value of FirstName may indicate test data"
+                .ErrorMessage = ERR_MSG_FNAME_TRAIN
                 .PII = EmployeeID
                 .PII_Type = ID_Type
                 .FirstName = FirstName
@@ -177,7 +177,7 @@ Public Class Form5Record_Dose
             With e
                 .IsValid = False
                 .LineNumber = LineNumber
-                .ErrorMessage = "LastName must be between 2 and 25 characters in length"
+                .ErrorMessage = ERR_MSG_LNAME
                 .PII = EmployeeID
                 .PII_Type = ID_Type
                 .FirstName = FirstName
@@ -192,7 +192,7 @@ Public Class Form5Record_Dose
         If LastName.ToUpper.Contains("TEST") Or LastName.ToUpper.Contains("TRAIN") Then
             With e
                 .IsValid = False
-                .ErrorMessage = "Value of LastName may indicate test data"
+                .ErrorMessage = ERR_MSG_LNAME_TRAIN
                 .LineNumber = LineNumber
                 .PII = EmployeeID
                 .PII_Type = ID_Type
@@ -220,7 +220,7 @@ Public Class Form5Record_Dose
                     With e
                         .IsValid = False
                         .LineNumber = LineNumber
-                        .ErrorMessage = "If Sex is indicated, value must be 'M', 'F', or 'U'"
+                        .ErrorMessage = ERR_MSG_SEX
                         .PII = EmployeeID
                         .PII_Type = ID_Type
                         .FirstName = FirstName
@@ -269,7 +269,7 @@ Public Class Form5Record_Dose
                 With e
                     .IsValid = False
                     .LineNumber = LineNumber
-                    .ErrorMessage = "Birthdate is not a valid date in format YYYYMMDD"
+                    .ErrorMessage = ERR_MSG_DOB
                     .PII = EmployeeID
                     .PII_Type = ID_Type
                     .FirstName = FirstName
@@ -290,7 +290,7 @@ Public Class Form5Record_Dose
                     With e
                         .IsValid = False
                         .LineNumber = LineNumber
-                        .ErrorMessage = "Birthdate should fall before end of monitoring period"
+                        .ErrorMessage = ERR_MSG_DOB_MONPER
                         .PII = EmployeeID
                         .PII_Type = ID_Type
                         .FirstName = FirstName
@@ -326,7 +326,7 @@ Public Class Form5Record_Dose
                         With e
                             .IsValid = False
                             .LineNumber = LineNumber
-                            .ErrorMessage = "Age during monitoring period was < 18 (minors have different dose requirements)"
+                            .ErrorMessage = ERR_MSG_DOB_MINOR
                             .PII = EmployeeID
                             .PII_Type = ID_Type
                             .FirstName = FirstName
@@ -351,7 +351,7 @@ Public Class Form5Record_Dose
                     With e
                         .IsValid = False
                         .LineNumber = LineNumber
-                        .ErrorMessage = "Age > 80 YO indicates possible error in birthdate"
+                        .ErrorMessage = ERR_MSG_DOB_AGE
                         .PII = EmployeeID
                         .PII_Type = ID_Type
                         .FirstName = FirstName
@@ -398,7 +398,7 @@ Public Class Form5Record_Dose
             With e
                 .IsValid = False
                 .LineNumber = LineNumber
-                .ErrorMessage = "Monitoring start is not a valid date in format YYYYMMDD"
+                .ErrorMessage = ERR_MSG_MONSTART
                 .PII = EmployeeID
                 .PII_Type = ID_Type
                 .FirstName = FirstName
@@ -416,7 +416,7 @@ Public Class Form5Record_Dose
                 With e
                     .IsValid = False
                     .LineNumber = LineNumber
-                    .ErrorMessage = "Dates before 1900 are likely not accurate"
+                    .ErrorMessage = ERR_MSG_DATE_1900
                     .PII = EmployeeID
                     .PII_Type = ID_Type
                     .FirstName = FirstName
@@ -437,7 +437,7 @@ Public Class Form5Record_Dose
                     With e
                         .IsValid = False
                         .LineNumber = LineNumber
-                        .ErrorMessage = "MonitoringStart must fall before the record preparation date"
+                        .ErrorMessage = ERR_MSG_MONSTART_PREPDATE
                         .PII = EmployeeID
                         .PII_Type = ID_Type
                         .FirstName = FirstName
@@ -486,7 +486,7 @@ Public Class Form5Record_Dose
             With e
                 .IsValid = False
                 .LineNumber = LineNumber
-                .ErrorMessage = "Monitoring end is not a valid date in format YYYYMMDD"
+                .ErrorMessage = ERR_MSG_MONEND
                 .PII = EmployeeID
                 .PII_Type = ID_Type
                 .FirstName = FirstName
@@ -507,7 +507,7 @@ Public Class Form5Record_Dose
                 With e
                     .IsValid = False
                     .LineNumber = LineNumber
-                    .ErrorMessage = "Monitoring period > 13 months"
+                    .ErrorMessage = ERR_MSG_MONPER_DURATION
                     .PII = EmployeeID
                     .PII_Type = ID_Type
                     .FirstName = FirstName
@@ -527,7 +527,7 @@ Public Class Form5Record_Dose
                 With e
                     .IsValid = False
                     .LineNumber = LineNumber
-                    .ErrorMessage = "Monitoring period end date must fall later than monitoring period start date"
+                    .ErrorMessage = ERR_MSG_MONPER_DATE_ORDER
                     .PII = EmployeeID
                     .PII_Type = ID_Type
                     .FirstName = FirstName
@@ -548,7 +548,7 @@ Public Class Form5Record_Dose
                     With e
                         .IsValid = False
                         .LineNumber = LineNumber
-                        .ErrorMessage = "Monitoring end date must fall before the record preparation date"
+                        .ErrorMessage = ERR_MSG_MONEND_AFTER_PREPDATE
                         .PII = EmployeeID
                         .PII_Type = ID_Type
                         .FirstName = FirstName
@@ -566,7 +566,7 @@ Public Class Form5Record_Dose
             If MonitoringEndDate.Year < 1900 Then
                 With e
                     .IsValid = False
-                    .ErrorMessage = "Dates before 1900 are likely not accurate"
+                    .ErrorMessage = ERR_MSG_DATE_1900
                     .LineNumber = LineNumber
                     .PII = EmployeeID
                     .PII_Type = ID_Type
@@ -593,7 +593,7 @@ Public Class Form5Record_Dose
         If (ReportType <> "R") And (ReportType <> "E") Then
             With e
                 .IsValid = False
-                .ErrorMessage = "Report Type must be 'R' or 'E'"
+                .ErrorMessage = ERR_MSG_REPTYPE
                 .LineNumber = LineNumber
                 .PII = EmployeeID
                 .PII_Type = ID_Type
@@ -611,7 +611,7 @@ Public Class Form5Record_Dose
             With e
                 .IsValid = False
                 .LineNumber = LineNumber
-                .ErrorMessage = "Reported dose is an estimate"
+                .ErrorMessage = ERR_MSG_REPTYPE_EST
                 .PII = EmployeeID
                 .PII_Type = ID_Type
                 .FirstName = FirstName
@@ -635,7 +635,7 @@ Public Class Form5Record_Dose
             With e
                 .IsValid = False
                 .LineNumber = LineNumber
-                .ErrorMessage = "Exposure Type must be 'R' or 'P'"
+                .ErrorMessage = ERR_MSG_EXTYPE
                 .PII = EmployeeID
                 .PII_Type = ID_Type
                 .FirstName = FirstName
@@ -677,7 +677,7 @@ Public Class Form5Record_Dose
                     With e
                         .IsValid = False
                         .LineNumber = LineNumber
-                        .ErrorMessage = "EDEX must be 'ND' or 'NR' or else a numeric value > zero"
+                        .ErrorMessage = ERR_MSG_EDEX
                         .PII = EmployeeID
                         .PII_Type = ID_Type
                         .FirstName = FirstName
@@ -699,7 +699,7 @@ Public Class Form5Record_Dose
                 With e
                     .IsValid = False
                     .LineNumber = LineNumber
-                    .ErrorMessage = "If numeric, EDEX should be < 5.0"
+                    .ErrorMessage = ERR_MSG_EDEX_HIGH
                     .PII = EmployeeID
                     .PII_Type = ID_Type
                     .FirstName = FirstName
@@ -721,7 +721,7 @@ Public Class Form5Record_Dose
                     With e
                         .IsValid = False
                         .LineNumber = LineNumber
-                        .ErrorMessage = "Decimal values for dosage fields must have 1 to 3 decimal places"
+                        .ErrorMessage = ERR_MSG_DOSE_DECIMALS
                         .PII = EmployeeID
                         .PII_Type = ID_Type
                         .FirstName = FirstName
@@ -741,7 +741,7 @@ Public Class Form5Record_Dose
                 With e
                     .IsValid = False
                     .LineNumber = LineNumber
-                    .ErrorMessage = "Value of dosage fields must be less than 999.999"
+                    .ErrorMessage = ERR_MSG_DOSE_MAX_VALUE
                     .PII = EmployeeID
                     .PII_Type = ID_Type
                     .FirstName = FirstName
@@ -771,7 +771,7 @@ Public Class Form5Record_Dose
                 With e
                     .IsValid = False
                     .LineNumber = LineNumber
-                    .ErrorMessage = "DDE must be 'ND' or 'NR' or else a numeric value > zero"
+                    .ErrorMessage = ERR_MSG_DDE
                     .PII = EmployeeID
                     .PII_Type = ID_Type
                     .FirstName = FirstName
@@ -789,7 +789,7 @@ Public Class Form5Record_Dose
             With e
                 .IsValid = False
                 .LineNumber = LineNumber
-                .ErrorMessage = "If numeric, DDE should be < 5.0"
+                .ErrorMessage = ERR_MSG_DDE_HIGH
                 .PII = EmployeeID
                 .PII_Type = ID_Type
                 .FirstName = FirstName
@@ -806,7 +806,7 @@ Public Class Form5Record_Dose
                 With e
                     .IsValid = False
                     .LineNumber = LineNumber
-                    .ErrorMessage = "Decimal values for dosage fields must have 1 to 3 decimal places"
+                    .ErrorMessage = ERR_MSG_DOSE_DECIMALS
                     .PII = EmployeeID
                     .PII_Type = ID_Type
                     .FirstName = FirstName
@@ -825,7 +825,7 @@ Public Class Form5Record_Dose
             With e
                 .IsValid = False
                 .LineNumber = LineNumber
-                .ErrorMessage = "Value of dosage fields must be less than 999.999"
+                .ErrorMessage = ERR_MSG_DOSE_MAX_VALUE
                 .PII = EmployeeID
                 .PII_Type = ID_Type
                 .FirstName = FirstName
@@ -852,7 +852,7 @@ Public Class Form5Record_Dose
                 With e
                     .IsValid = False
                     .LineNumber = LineNumber
-                    .ErrorMessage = "LDE must be 'ND' or 'NR' or else a numeric value > zero"
+                    .ErrorMessage = ERR_MSG_LDE
                     .PII = EmployeeID
                     .PII_Type = ID_Type
                     .FirstName = FirstName
@@ -873,7 +873,7 @@ Public Class Form5Record_Dose
             With e
                 .IsValid = False
                 .LineNumber = LineNumber
-                .ErrorMessage = "If numeric, LDE should be < 15.0"
+                .ErrorMessage = ERR_MSG_LDE_HIGH
                 .PII = EmployeeID
                 .PII_Type = ID_Type
                 .FirstName = FirstName
@@ -890,7 +890,7 @@ Public Class Form5Record_Dose
                 With e
                     .IsValid = False
                     .LineNumber = LineNumber
-                    .ErrorMessage = "Decimal values for dosage fields must have 1 to 3 decimal places"
+                    .ErrorMessage = ERR_MSG_DOSE_DECIMALS
                     .PII = EmployeeID
                     .PII_Type = ID_Type
                     .FirstName = FirstName
@@ -909,7 +909,7 @@ Public Class Form5Record_Dose
             With e
                 .IsValid = False
                 .LineNumber = LineNumber
-                .ErrorMessage = "Value of dosage fields must be less than 999.999"
+                .ErrorMessage = ERR_MSG_DOSE_MAX_VALUE
                 .PII = EmployeeID
                 .PII_Type = ID_Type
                 .FirstName = FirstName
@@ -936,7 +936,7 @@ Public Class Form5Record_Dose
                 With e
                     .IsValid = False
                     .LineNumber = LineNumber
-                    .ErrorMessage = "SDE_WB must be 'ND' or 'NR' or else a numeric value > zero"
+                    .ErrorMessage = ERR_MSG_SDE_WB
                     .PII = EmployeeID
                     .PII_Type = ID_Type
                     .FirstName = FirstName
@@ -956,7 +956,7 @@ Public Class Form5Record_Dose
             With e
                 .IsValid = False
                 .LineNumber = LineNumber
-                .ErrorMessage = "If numeric, SDE_WB should be < 50.0"
+                .ErrorMessage = ERR_MSG_SDE_WB_HIGH
                 .PII = EmployeeID
                 .PII_Type = ID_Type
                 .FirstName = FirstName
@@ -973,7 +973,7 @@ Public Class Form5Record_Dose
                 With e
                     .IsValid = False
                     .LineNumber = LineNumber
-                    .ErrorMessage = "Decimal values for dosage fields must have 1 to 3 decimal places"
+                    .ErrorMessage = ERR_MSG_DOSE_DECIMALS
                     .PII = EmployeeID
                     .PII_Type = ID_Type
                     .FirstName = FirstName
@@ -992,7 +992,7 @@ Public Class Form5Record_Dose
             With e
                 .IsValid = False
                 .LineNumber = LineNumber
-                .ErrorMessage = "Value of dosage fields must be less than 999.999"
+                .ErrorMessage = ERR_MSG_DOSE_MAX_VALUE
                 .PII = EmployeeID
                 .PII_Type = ID_Type
                 .FirstName = FirstName
@@ -1018,7 +1018,7 @@ Public Class Form5Record_Dose
             If (Not (IsDecimalNumber(SDE_ME))) OrElse (CDec(SDE_ME) <= 0) Then
                 With e
                     .IsValid = False
-                    .ErrorMessage = "SDE_ME must be 'ND' or 'NR' or else a numeric value > zero"
+                    .ErrorMessage = ERR_MSG_SDE_ME
                     .LineNumber = LineNumber
                     .PII = EmployeeID
                     .PII_Type = ID_Type
@@ -1039,7 +1039,7 @@ Public Class Form5Record_Dose
             With e
                 .IsValid = False
                 .LineNumber = LineNumber
-                .ErrorMessage = "If numeric, SDE_ME should be < 50.0"
+                .ErrorMessage = ERR_MSG_SDE_ME_HIGH
                 .PII = EmployeeID
                 .PII_Type = ID_Type
                 .FirstName = FirstName
@@ -1056,7 +1056,7 @@ Public Class Form5Record_Dose
                 With e
                     .IsValid = False
                     .LineNumber = LineNumber
-                    .ErrorMessage = "Decimal values for dosage fields must have 1 to 3 decimal places"
+                    .ErrorMessage = ERR_MSG_DOSE_DECIMALS
                     .PII = EmployeeID
                     .PII_Type = ID_Type
                     .FirstName = FirstName
@@ -1075,7 +1075,7 @@ Public Class Form5Record_Dose
             With e
                 .IsValid = False
                 .LineNumber = LineNumber
-                .ErrorMessage = "Value of dosage fields must be less than 999.999"
+                .ErrorMessage = ERR_MSG_DOSE_MAX_VALUE
                 .PII = EmployeeID
                 .PII_Type = ID_Type
                 .FirstName = FirstName
@@ -1112,7 +1112,7 @@ Public Class Form5Record_Dose
                 With e
                     .IsValid = False
                     .LineNumber = LineNumber
-                    .ErrorMessage = "CEDE must be 'ND' or 'NR' or else a numeric value > zero"
+                    .ErrorMessage = ERR_MSG_CEDE
                     .PII = EmployeeID
                     .PII_Type = ID_Type
                     .FirstName = FirstName
@@ -1137,7 +1137,7 @@ Public Class Form5Record_Dose
             With e
                 .IsValid = False
                 .LineNumber = LineNumber
-                .ErrorMessage = "IF CEDE >= 1.0 then CDE must be > zero"
+                .ErrorMessage = ERR_MSG_CEDE_CDE
                 .PII = EmployeeID
                 .PII_Type = ID_Type
                 .FirstName = FirstName
@@ -1154,7 +1154,7 @@ Public Class Form5Record_Dose
             With e
                 .IsValid = False
                 .LineNumber = LineNumber
-                .ErrorMessage = "If numeric, CEDE should be < 5.0"
+                .ErrorMessage = ERR_MSG_CEDE_HIGH
                 .PII = EmployeeID
                 .PII_Type = ID_Type
                 .FirstName = FirstName
@@ -1171,7 +1171,7 @@ Public Class Form5Record_Dose
                 With e
                     .IsValid = False
                     .LineNumber = LineNumber
-                    .ErrorMessage = "Decimal values for dosage fields must have 1 to 3 decimal places"
+                    .ErrorMessage = ERR_MSG_DOSE_DECIMALS
                     .PII = EmployeeID
                     .PII_Type = ID_Type
                     .FirstName = FirstName
@@ -1191,7 +1191,7 @@ Public Class Form5Record_Dose
             With e
                 .IsValid = False
                 .LineNumber = LineNumber
-                .ErrorMessage = "Value of dosage fields must be less than 999.999"
+                .ErrorMessage = ERR_MSG_DOSE_MAX_VALUE
                 .PII = EmployeeID
                 .PII_Type = ID_Type
                 .FirstName = FirstName
@@ -1224,7 +1224,7 @@ Public Class Form5Record_Dose
                 With e
                     .IsValid = False
                     .LineNumber = intakeLineNbr
-                    .ErrorMessage = "If a dose record has CEDE value > 0 then there must be a corresponding intake record"
+                    .ErrorMessage = ERR_MSG_CEDE_NO_INTAKE
                     .PII = EmployeeID
                     .PII_Type = ID_Type
                     .FirstName = FirstName
@@ -1257,7 +1257,7 @@ Public Class Form5Record_Dose
                 With e
                     .IsValid = False
                     .LineNumber = intakeLineNbr
-                    .ErrorMessage = "If a corresponding intake record exists, the dose record's CEDE value must be > 0"
+                    .ErrorMessage = ERR_MSG_INTAKE_NO_CEDE
                     .PII = EmployeeID
                     .PII_Type = ID_Type
                     .FirstName = FirstName
@@ -1289,7 +1289,7 @@ Public Class Form5Record_Dose
             If (Not (IsDecimalNumber(CDE))) OrElse (CDec(CDE) <= 0) Then
                 With e
                     .IsValid = False
-                    .ErrorMessage = "CDE must be positive numeric value, or else 'ND' or 'NR' or 'NC'"
+                    .ErrorMessage = ERR_MSG_CDE
                     .LineNumber = LineNumber
                     .PII = EmployeeID
                     .PII_Type = ID_Type
@@ -1311,7 +1311,7 @@ Public Class Form5Record_Dose
             With e
                 .IsValid = False
                 .LineNumber = LineNumber
-                .ErrorMessage = "If CDE = 'NC' then TODE must also = 'NC'"
+                .ErrorMessage = ERR_MSG_CDE_NC
                 .PII = EmployeeID
                 .PII_Type = ID_Type
                 .FirstName = FirstName
@@ -1328,7 +1328,7 @@ Public Class Form5Record_Dose
             With e
                 .IsValid = False
                 .LineNumber = LineNumber
-                .ErrorMessage = "If numeric, CDE should be < 50"
+                .ErrorMessage = ERR_MSG_CDE_HIGH
                 .PII = EmployeeID
                 .PII_Type = ID_Type
                 .FirstName = FirstName
@@ -1345,7 +1345,7 @@ Public Class Form5Record_Dose
                 With e
                     .IsValid = False
                     .LineNumber = LineNumber
-                    .ErrorMessage = "Decimal values for dosage fields must have 1 to 3 decimal places"
+                    .ErrorMessage = ERR_MSG_DOSE_DECIMALS
                     .PII = EmployeeID
                     .PII_Type = ID_Type
                     .FirstName = FirstName
@@ -1364,7 +1364,7 @@ Public Class Form5Record_Dose
             With e
                 .IsValid = False
                 .LineNumber = LineNumber
-                .ErrorMessage = "Value of dosage fields must be less than 999.999"
+                .ErrorMessage = ERR_MSG_DOSE_MAX_VALUE
                 .PII = EmployeeID
                 .PII_Type = ID_Type
                 .FirstName = FirstName
@@ -1404,7 +1404,7 @@ Public Class Form5Record_Dose
             If (Not (IsDecimalNumber(TEDE))) OrElse (CDec(TEDE) <= 0) Then
                 With e
                     .IsValid = False
-                    .ErrorMessage = "TEDE must be positive numeric value, or else 'ND' or 'NR'"
+                    .ErrorMessage = ERR_MSG_TEDE
                     .LineNumber = LineNumber
                     .PII = EmployeeID
                     .PII_Type = ID_Type
@@ -1424,7 +1424,7 @@ Public Class Form5Record_Dose
         If (IsDecimalNumber(TEDE)) AndAlso (CDec(TEDE) >= 5) AndAlso (CDec(TEDE) <= 999.999) Then
             With e
                 .IsValid = False
-                .ErrorMessage = "Numeric TEDE values should be < 5.0"
+                .ErrorMessage = ERR_MSG_TEDE_HIGH
                 .LineNumber = LineNumber
                 .PII = EmployeeID
                 .PII_Type = ID_Type
@@ -1459,7 +1459,7 @@ Public Class Form5Record_Dose
                     With e
                         .IsValid = False
                         .LineNumber = LineNumber
-                        .ErrorMessage = "TEDE must = EDEX + CEDE"
+                        .ErrorMessage = ERR_MSG_TEDE_SUM_EDEX
                         .PII = EmployeeID
                         .PII_Type = ID_Type
                         .FirstName = FirstName
@@ -1485,7 +1485,7 @@ Public Class Form5Record_Dose
                     With e
                         .IsValid = False
                         .LineNumber = LineNumber
-                        .ErrorMessage = "TEDE must = DDE + CEDE"
+                        .ErrorMessage = ERR_MSG_TEDE_SUM
                         .PII = EmployeeID
                         .PII_Type = ID_Type
                         .FirstName = FirstName
@@ -1504,7 +1504,7 @@ Public Class Form5Record_Dose
                 With e
                     .IsValid = False
                     .LineNumber = LineNumber
-                    .ErrorMessage = "Decimal values for dosage fields must have 1 to 3 decimal places"
+                    .ErrorMessage = ERR_MSG_DOSE_DECIMALS
                     .PII = EmployeeID
                     .PII_Type = ID_Type
                     .FirstName = FirstName
@@ -1523,7 +1523,7 @@ Public Class Form5Record_Dose
             With e
                 .IsValid = False
                 .LineNumber = LineNumber
-                .ErrorMessage = "Value of dosage fields must be less than 999.999"
+                .ErrorMessage = ERR_MSG_DOSE_MAX_VALUE
                 .PII = EmployeeID
                 .PII_Type = ID_Type
                 .FirstName = FirstName
@@ -1544,7 +1544,7 @@ Public Class Form5Record_Dose
                     With e
                         .IsValid = False
                         .LineNumber = LineNumber
-                        .ErrorMessage = "If EDEX = ND and CEDE = NR, then TEDE must = ND"
+                        .ErrorMessage = ERR_MSG_TEDE_NR_ND_MATH_1
                         .PII = EmployeeID
                         .PII_Type = ID_Type
                         .FirstName = FirstName
@@ -1564,7 +1564,7 @@ Public Class Form5Record_Dose
                     With e
                         .IsValid = False
                         .LineNumber = LineNumber
-                        .ErrorMessage = "If EDEX = NR and CEDE = ND, then TEDE must = ND"
+                        .ErrorMessage = ERR_MSG_TEDE_NR_ND_MATH_2
                         .PII = EmployeeID
                         .PII_Type = ID_Type
                         .FirstName = FirstName
@@ -1584,7 +1584,7 @@ Public Class Form5Record_Dose
                     With e
                         .IsValid = False
                         .LineNumber = LineNumber
-                        .ErrorMessage = "If EDEX = ND and CEDE = ND, then TEDE must = ND"
+                        .ErrorMessage = ERR_MSG_TEDE_NR_ND_MATH_3
                         .PII = EmployeeID
                         .PII_Type = ID_Type
                         .FirstName = FirstName
@@ -1604,7 +1604,7 @@ Public Class Form5Record_Dose
                     With e
                         .IsValid = False
                         .LineNumber = LineNumber
-                        .ErrorMessage = "If EDEX = NR and CEDE = NR, then TEDE must = NR"
+                        .ErrorMessage = ERR_MSG_TEDE_NR_ND_MATH_4
                         .PII = EmployeeID
                         .PII_Type = ID_Type
                         .FirstName = FirstName
@@ -1626,7 +1626,7 @@ Public Class Form5Record_Dose
                     With e
                         .IsValid = False
                         .LineNumber = LineNumber
-                        .ErrorMessage = "If DDE = ND and CEDE = NR, then TEDE must = ND"
+                        .ErrorMessage = ERR_MSG_TEDE_NR_ND_MATH_1_REV2
                         .PII = EmployeeID
                         .PII_Type = ID_Type
                         .FirstName = FirstName
@@ -1646,7 +1646,7 @@ Public Class Form5Record_Dose
                     With e
                         .IsValid = False
                         .LineNumber = LineNumber
-                        .ErrorMessage = "If DDE = NR and CEDE = ND, then TEDE must = ND"
+                        .ErrorMessage = ERR_MSG_TEDE_NR_ND_MATH_2_REV2
                         .PII = EmployeeID
                         .PII_Type = ID_Type
                         .FirstName = FirstName
@@ -1666,7 +1666,7 @@ Public Class Form5Record_Dose
                     With e
                         .IsValid = False
                         .LineNumber = LineNumber
-                        .ErrorMessage = "If DDE = ND and CEDE = ND, then TEDE must = ND"
+                        .ErrorMessage = ERR_MSG_TEDE_NR_ND_MATH_3_REV2
                         .PII = EmployeeID
                         .PII_Type = ID_Type
                         .FirstName = FirstName
@@ -1686,7 +1686,7 @@ Public Class Form5Record_Dose
                     With e
                         .IsValid = False
                         .LineNumber = LineNumber
-                        .ErrorMessage = "If DDE = NR and CEDE = NR, then TEDE must = NR"
+                        .ErrorMessage = ERR_MSG_TEDE_NR_ND_MATH_4_REV2
                         .PII = EmployeeID
                         .PII_Type = ID_Type
                         .FirstName = FirstName
@@ -1729,7 +1729,7 @@ Public Class Form5Record_Dose
                 With e
                     .IsValid = False
                     .LineNumber = LineNumber
-                    .ErrorMessage = "TODE must be positive numeric value, or else 'ND' or 'NR' or 'NC'"
+                    .ErrorMessage = ERR_MSG_TODE
                     .PII = EmployeeID
                     .PII_Type = ID_Type
                     .FirstName = FirstName
@@ -1749,7 +1749,7 @@ Public Class Form5Record_Dose
             With e
                 .IsValid = False
                 .LineNumber = LineNumber
-                .ErrorMessage = "If TODE = 'NC' Then CDE must = 'NC'"
+                .ErrorMessage = ERR_MSG_TODE_NC
                 .PII = EmployeeID
                 .PII_Type = ID_Type
                 .FirstName = FirstName
@@ -1766,7 +1766,7 @@ Public Class Form5Record_Dose
                 With e
                     .IsValid = False
                     .LineNumber = LineNumber
-                    .ErrorMessage = "Decimal values for dosage fields must have 1 to 3 decimal places"
+                    .ErrorMessage = ERR_MSG_DOSE_DECIMALS
                     .PII = EmployeeID
                     .PII_Type = ID_Type
                     .FirstName = FirstName
@@ -1785,7 +1785,7 @@ Public Class Form5Record_Dose
             With e
                 .IsValid = False
                 .LineNumber = LineNumber
-                .ErrorMessage = "Value of dosage fields must be less than 999.999"
+                .ErrorMessage = ERR_MSG_DOSE_MAX_VALUE
                 .PII = EmployeeID
                 .PII_Type = ID_Type
                 .FirstName = FirstName
@@ -1811,7 +1811,7 @@ Public Class Form5Record_Dose
                 e.LineNumber = LineNumber
                 With e
                     .IsValid = False
-                    .ErrorMessage = "TODE must = DDE + CDE"
+                    .ErrorMessage = ERR_MSG_TODE_SUM
                     .PII = EmployeeID
                     .PII_Type = ID_Type
                     .FirstName = FirstName
@@ -1834,7 +1834,7 @@ Public Class Form5Record_Dose
                     With e
                         .IsValid = False
                         .LineNumber = LineNumber
-                        .ErrorMessage = "If DDE = NR and CDE = ND, then TODE must = ND"
+                        .ErrorMessage = ERR_MSG_TODE_NR_ND_MATH_1
                         .PII = EmployeeID
                         .PII_Type = ID_Type
                         .FirstName = FirstName
@@ -1854,7 +1854,7 @@ Public Class Form5Record_Dose
                     With e
                         .IsValid = False
                         .LineNumber = LineNumber
-                        .ErrorMessage = "If DDE = NR and CDE = ND, then TODE must = ND"
+                        .ErrorMessage = ERR_MSG_TODE_NR_ND_MATH_1
                         .PII = EmployeeID
                         .PII_Type = ID_Type
                         .FirstName = FirstName
@@ -1874,7 +1874,7 @@ Public Class Form5Record_Dose
                     With e
                         .IsValid = False
                         .LineNumber = LineNumber
-                        .ErrorMessage = "If DDE = ND and CDE = NR, then TODE must = ND"
+                        .ErrorMessage = ERR_MSG_TODE_NR_ND_MATH_2
                         .PII = EmployeeID
                         .PII_Type = ID_Type
                         .FirstName = FirstName
@@ -1894,7 +1894,7 @@ Public Class Form5Record_Dose
                     With e
                         .IsValid = False
                         .LineNumber = LineNumber
-                        .ErrorMessage = "If DDE = ND and CDE = NR, then TODE must = ND"
+                        .ErrorMessage = ERR_MSG_TODE_NR_ND_MATH_2
                         .PII = EmployeeID
                         .PII_Type = ID_Type
                         .FirstName = FirstName
@@ -1914,7 +1914,7 @@ Public Class Form5Record_Dose
                     With e
                         .IsValid = False
                         .LineNumber = LineNumber
-                        .ErrorMessage = "If DDE = ND and CDE = ND, then TODE must = ND"
+                        .ErrorMessage = ERR_MSG_TODE_NR_ND_MATH_3
                         .PII = EmployeeID
                         .PII_Type = ID_Type
                         .FirstName = FirstName
@@ -1934,7 +1934,7 @@ Public Class Form5Record_Dose
                     With e
                         .IsValid = False
                         .LineNumber = LineNumber
-                        .ErrorMessage = "If DDE = ND and CDE = ND, then TODE must = ND"
+                        .ErrorMessage = ERR_MSG_TODE_NR_ND_MATH_3
                         .PII = EmployeeID
                         .PII_Type = ID_Type
                         .FirstName = FirstName
@@ -1954,7 +1954,7 @@ Public Class Form5Record_Dose
                     With e
                         .IsValid = False
                         .LineNumber = LineNumber
-                        .ErrorMessage = "If DDE = NR and CDE = NR, then TODE must = NR"
+                        .ErrorMessage = ERR_MSG_TODE_NR_ND_MATH_4
                         .PII = EmployeeID
                         .PII_Type = ID_Type
                         .FirstName = FirstName
@@ -1974,7 +1974,7 @@ Public Class Form5Record_Dose
                     With e
                         .IsValid = False
                         .LineNumber = LineNumber
-                        .ErrorMessage = "If DDE = NR and CDE = NR, then TODE must = NR"
+                        .ErrorMessage = ERR_MSG_TODE_NR_ND_MATH_4
                         .PII = EmployeeID
                         .PII_Type = ID_Type
                         .FirstName = FirstName

@@ -38,7 +38,7 @@ Public Class Form5Record_Intake
         If Not Nuclides.NuclidesList.Contains(Nuclide.ToUpper()) Then
             e.LineNumber = LineNumber
             e.IsValid = False
-            e.ErrorMessage = "Nuclide is not valid"
+            e.ErrorMessage = ERR_MSG_NUCLIDE
             e.PII = EmployeeID
             e.PII_Type = ID_Type
         Else
@@ -75,7 +75,7 @@ Public Class Form5Record_Intake
                 LungClearanceClass <> "S" And
                 LungClearanceClass <> "V" Then
                 e.IsValid = False
-                e.ErrorMessage = "Invalid Class for intake record. If Mode is 'H' then Class must be one of 'D' or 'Y' or 'W' or 'F' or 'M' or 'S' or 'V'"
+                e.ErrorMessage = ERR_MSG_CLASS_MODE_H
                 e.LineNumber = LineNumber
                 e.PII = EmployeeID
                 e.PII_Type = ID_Type
@@ -88,7 +88,7 @@ Public Class Form5Record_Intake
         If Me.Mode = "B" And LungClearanceClass <> "O" Then
             e.LineNumber = LineNumber
             e.IsValid = False
-            e.ErrorMessage = "Invalid Class for intake record. If Mode is 'B' then Class must be 'O'"
+            e.ErrorMessage = ERR_MSG_CLASS_MODE_B
             e.PII = EmployeeID
             e.PII_Type = ID_Type
             Exit Sub
@@ -100,7 +100,7 @@ Public Class Form5Record_Intake
         If Me.Mode = "J" And LungClearanceClass <> "J" Then
             e.LineNumber = LineNumber
             e.IsValid = False
-            e.ErrorMessage = "Invalid Class for intake record. If Mode is 'J' then Class must be 'J'"
+            e.ErrorMessage = ERR_MSG_CLASS_MODE_J
             e.PII = EmployeeID
             e.PII_Type = ID_Type
             Exit Sub
@@ -112,7 +112,7 @@ Public Class Form5Record_Intake
         If Me.Mode = "G" And LungClearanceClass <> "G" Then
             e.LineNumber = LineNumber
             e.IsValid = False
-            e.ErrorMessage = "Invalid Class for intake record. If Mode is 'G' then Class must be 'G'"
+            e.ErrorMessage = ERR_MSG_CLASS_MODE_G
             e.PII = EmployeeID
             e.PII_Type = ID_Type
             Exit Sub
@@ -137,7 +137,7 @@ Public Class Form5Record_Intake
             LungClearanceClass <> "O" Then
             e.LineNumber = LineNumber
             e.IsValid = False
-            e.ErrorMessage = "Class must be one of 'D', 'Y', 'W', 'F', 'M', 'S', 'V', 'J', 'G' or 'O'"
+            e.ErrorMessage = ERR_MSG_CLASS_VALUE
             e.PII = EmployeeID
             e.PII_Type = ID_Type
         Else
@@ -155,7 +155,7 @@ Public Class Form5Record_Intake
     Private Sub ValidateMode(ByVal sender As Object, ByVal e As Validation.CustomValidationEventArgs)
         If Mode <> "H" And Mode <> "B" And Mode <> "J" And Mode <> "G" Then
             e.IsValid = False
-            e.ErrorMessage = "Invalid Mode, must be one of 'H' or 'B' or 'J' or 'G'"
+            e.ErrorMessage = ERR_MSG_MODE_INVALID
             e.LineNumber = LineNumber
             e.PII = EmployeeID
             e.PII_Type = ID_Type
@@ -180,7 +180,7 @@ Public Class Form5Record_Intake
         Dim result As Boolean = Decimal.TryParse(Intake, NumberStyles.Float, New CultureInfo("en-US"), dose) AndAlso dose > 0D
         If Not result Then
             e.LineNumber = LineNumber
-            e.ErrorMessage = "Intake does not appear to be a valid number"
+            e.ErrorMessage = ERR_MSG_INTAKE_POSITIVE_NUM
             e.IsValid = False
             e.PII = EmployeeID
             e.PII_Type = ID_Type

@@ -73,7 +73,7 @@ Public Class Header
         If Not Regex.IsMatch(PrimaryLicense, "^[A-Za-z0-9-]+$") Then
             e.IsValid = False
             e.LineNumber = 1
-            e.ErrorMessage = "License numbers may only contain numbers, letters A through Z or hyphen"
+            e.ErrorMessage = ERR_MSG_LICENSE
         Else
             e.IsValid = True
         End If
@@ -83,7 +83,7 @@ Public Class Header
         If PrimaryLicense.Length < 3 Or PrimaryLicense.Length > 13 Then
             e.IsValid = False
             e.LineNumber = 1
-            e.ErrorMessage = "License numbers must be between 3 and 13 characters long"
+            e.ErrorMessage = ERR_MSG_LICENSE_LENGTH
         Else
             e.IsValid = True
         End If
@@ -115,7 +115,7 @@ Public Class Header
         If PrepDateAsDate = Utility.DTM_MIN_VALUE Then
             e.IsValid = False
             e.LineNumber = 1
-            e.ErrorMessage = "Preparation Date is not a valid date in format YYYYMMDD"
+            e.ErrorMessage = ERR_MSG_PREP_DATE
         Else
             e.IsValid = True
         End If
@@ -126,7 +126,7 @@ Public Class Header
         If PrepDateAsDate > Utility.DTM_MIN_VALUE AndAlso PrepDateAsDate.Year < 1900 Then
             e.IsValid = False
             e.LineNumber = 1
-            e.ErrorMessage = "Dates before 1900 are likely not accurate"
+            e.ErrorMessage = ERR_MSG_DATE_1900
         Else
             e.IsValid = True
         End If
@@ -137,7 +137,7 @@ Public Class Header
         If PrepDateAsDate > Utility.DTM_MIN_VALUE AndAlso PrepDateAsDate > Today Then
             e.IsValid = False
             e.LineNumber = Me.LineNumber
-            e.ErrorMessage = "Preparation Date cannot fall after today's date"
+            e.ErrorMessage = ERR_MSG_PREP_DATE_TODAY
         Else
             e.IsValid = True
         End If
@@ -156,7 +156,7 @@ Public Class Header
         If Not LicenseeName.All(Function(c As Char) c <= ChrW(255)) Then
             e.IsValid = False
             e.LineNumber = Me.LineNumber
-            e.ErrorMessage = "Licensee Name contains invalid characters"
+            e.ErrorMessage = ERR_MSG_LICENSEE
         Else
             e.IsValid = True
         End If
@@ -165,7 +165,7 @@ Public Class Header
         If LicenseeName.Length < 3 Or LicenseeName.Length > 72 Then
             e.IsValid = False
             e.LineNumber = 1
-            e.ErrorMessage = "Licensee name must be between 3 and 72 characters long"
+            e.ErrorMessage = ERR_MSG_LICENSEE_LENGTH
         Else
             e.IsValid = True
         End If
@@ -182,7 +182,7 @@ Public Class Header
         If Not Contact.All(Function(c As Char) c <= ChrW(255)) Then
             e.IsValid = False
             e.LineNumber = 1
-            e.ErrorMessage = "Contact field contains invalid characters"
+            e.ErrorMessage = ERR_MSG_CONTACT
         Else
             e.IsValid = True
         End If
@@ -191,7 +191,7 @@ Public Class Header
         If Contact.Length < 3 Or Contact.Length > 72 Then
             e.IsValid = False
             e.LineNumber = 1
-            e.ErrorMessage = "Contact field may contain between 3 and 72 characters"
+            e.ErrorMessage = ERR_MSG_CONTACT_LENGTH
         Else
             e.IsValid = True
         End If
@@ -208,7 +208,7 @@ Public Class Header
         If Not Regex.IsMatch(PhoneNumber, "^[0-9()/-]+$") Then
             e.IsValid = False
             e.LineNumber = 1
-            e.ErrorMessage = "Phone number contains invalid characters"
+            e.ErrorMessage = ERR_MSG_PHONE
         Else
             e.IsValid = True
         End If
@@ -218,7 +218,7 @@ Public Class Header
         If PhoneNumber.Length < 10 Or PhoneNumber.Length > 14 Then
             e.IsValid = False
             e.LineNumber = 1
-            e.ErrorMessage = "Phone number must contain between 10 and 14 characters"
+            e.ErrorMessage = ERR_MSG_PHONE_LENGTH
         Else
             e.IsValid = True
         End If
@@ -247,7 +247,7 @@ Public Class Header
                     e.LineNumber = 1
                     e.CharNumber = charNum
                     e.ColumnNumber = columnNum
-                    e.ErrorMessage = "License numbers may only contain numbers, letters A through Z or hyphen"
+                    e.ErrorMessage = ERR_MSG_LICENSE
                     Return
                 End If
                 charNum += 14
@@ -270,7 +270,7 @@ Public Class Header
                     e.LineNumber = 1
                     e.CharNumber = charNum
                     e.ColumnNumber = columnNum
-                    e.ErrorMessage = "License numbers must be between 3 and 13 characters long"
+                    e.ErrorMessage = ERR_MSG_LICENSE_LENGTH
                     Return
                 End If
                 charNum += 14

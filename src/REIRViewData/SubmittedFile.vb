@@ -142,7 +142,7 @@ Public Class SubmittedFile
             If invalidLicenseNumber Then
                 e.IsValid = False
                 e.LineNumber = lineNumber
-                e.ErrorMessage = "Record primary license does not match any license number in file header"
+                e.ErrorMessage = ERR_MSG_LICENSE_NO_MATCH
                 e.PII = piiValue
                 e.PII_Type = piiType
                 e.FirstName = firstName
@@ -173,7 +173,7 @@ Public Class SubmittedFile
                 e.IsValid = False
                 ' The error belongs to the file as a whole, so no row's line number is given.
                 e.LineNumber = 0
-                e.ErrorMessage = "All records must exist within same monitoring year"
+                e.ErrorMessage = ERR_MSG_MONYEAR_OUTLIER
                 Exit Sub
             End If
         End If
@@ -255,7 +255,7 @@ Public Class SubmittedFile
         If invalidRecords Then
             e.IsValid = False
             e.LineNumber = lineNumber
-            e.ErrorMessage = String.Format("Multiple dose records with contiguous monitoring periods exist for a given individual. See lines {0} and {1}.", lineNumber.ToString, otherLineNumber.ToString)
+            e.ErrorMessage = String.Format(ERR_MSG_MULTIPLE_DOSE_CONTIG, lineNumber.ToString, otherLineNumber.ToString)
             e.PII = empId
             e.PII_Type = pt
             e.FirstName = firstName
@@ -322,7 +322,7 @@ Public Class SubmittedFile
         If invalidRecords Then
             e.IsValid = False
             e.LineNumber = lineNumber
-            e.ErrorMessage = String.Format("Multiple dose records with overlapping monitoring periods exist for a given individual. See lines {0} and {1}.", lineNumber.ToString, otherLineNumber.ToString)
+            e.ErrorMessage = String.Format(ERR_MSG_MULTIPLE_DOSE_OVERLAP, lineNumber.ToString, otherLineNumber.ToString)
             e.PII = empId
             e.PII_Type = pt
             e.FirstName = firstName

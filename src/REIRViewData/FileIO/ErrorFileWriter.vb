@@ -52,7 +52,7 @@ Namespace FileIO
             'If there are no messages, then indicate as much
             If messages.Count = 0 AndAlso submitted.MalformedRows.Count = 0 Then
                 ' Printed only when there are neither validation messages nor malformed rows.
-                sb.AppendLine("No validation errors or warnings were found in the submitted file.")
+                sb.AppendLine(NO_ERRORS_FOUND)
             Else
                 'Add error information to output from messages, by line number
 

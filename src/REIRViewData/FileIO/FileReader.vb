@@ -60,7 +60,7 @@ Namespace FileIO
                         Dim record As DataRowBase = GetRecord(lineNumber, recordString, file, header.IsRevision3)
 
                         'Throw an exception if the record is null and cannot be processed.
-                        If record Is Nothing Then Throw New RowFormattingException(String.Format("REIRView cannot read the record at line number {0} and is unable to ensure accurate validation of your file. Please contact system support.", lineNumber), lineNumber)
+                        If record Is Nothing Then Throw New RowFormattingException(String.Format(ERR_MSG_RECORD_FORMAT, lineNumber), lineNumber)
 
                         'Deal with the returned record
                         If record IsNot Nothing AndAlso Not record.IsValid AndAlso TypeOf record Is MalformedRow Then
@@ -75,7 +75,7 @@ Namespace FileIO
                     ' validation entirely.
                     file.Validator.Validate()
                 Else
-                    Throw New HeaderFormattingException("REIRView cannot read the header and is unable to ensure accurate validation of your file. Make sure your file is formatted correctly. If you need more assistance, please contact system support.")
+                    Throw New HeaderFormattingException(ERR_MSG_HEADER_FORMAT)
                 End If
 
             End Using
@@ -120,7 +120,7 @@ Namespace FileIO
                     ' The start index is a running total of each field's width plus its one
                     ' separating space: 13 + 1 = 14 for the license.
                     malformedfieldstartindex = 14
-                    malformedfieldmessage = "License numbers must be between 3 and 13 characters long"
+                    malformedfieldmessage = ERR_MSG_LICENSE_LENGTH
 
                     strReader.Read(comp_lic_no, 0, 13)
                     Utility.ReadSpaceBetweenFields(strReader)
@@ -143,7 +143,7 @@ Namespace FileIO
                             malformedfieldnumber += 1
                             ' 14 + 10 + 1 = 25 for a revision header.
                             malformedfieldstartindex += 11
-                            malformedfieldmessage = "Revision field may not contain more than 10 characters"
+                            malformedfieldmessage = ERR_MSG_REVISION_LENGTH
 
                             headerIsRevision3 = True
 
@@ -176,7 +176,7 @@ Namespace FileIO
                     ' is read. Worked totals: 14 + 9 = 23 without a revision field, 25 + 9 = 34
                     ' with one.
                     malformedfieldstartindex += 9
-                    malformedfieldmessage = "Date fields must be 8 characters long"
+                    malformedfieldmessage = ERR_MSG_DATE_LENGTH
 
                     Utility.ReadSpaceBetweenFields(strReader)
 
@@ -185,7 +185,7 @@ Namespace FileIO
                     malformedfieldnumber += 1
                     ' 72 characters plus one separator.
                     malformedfieldstartindex += 73
-                    malformedfieldmessage = "Licensee name must be between 3 and 72 characters long"
+                    malformedfieldmessage = ERR_MSG_LICENSEE_LENGTH
 
                     strReader.Read(licensee_name, 0, 72)
                     Utility.ReadSpaceBetweenFields(strReader)
@@ -194,7 +194,7 @@ Namespace FileIO
                     malformedfieldname = "Contact"
                     malformedfieldnumber += 1
                     malformedfieldstartindex += 73
-                    malformedfieldmessage = "Contact field may contain between 3 and 72 characters"
+                    malformedfieldmessage = ERR_MSG_CONTACT_LENGTH
 
                     strReader.Read(contact, 0, 72) : Utility.ReadSpaceBetweenFields(strReader)
 
@@ -202,7 +202,7 @@ Namespace FileIO
                     malformedfieldname = "Phone Number"
                     malformedfieldnumber += 1
                     malformedfieldstartindex += 15
-                    malformedfieldmessage = "Phone number must contain between 10 and 14 characters"
+                    malformedfieldmessage = ERR_MSG_PHONE_LENGTH
 
                     strReader.Read(phone_no, 0, 14)
                     Utility.ReadSpaceBetweenFields(strReader)
@@ -216,7 +216,7 @@ Namespace FileIO
                         malformedfieldname = "Other Licenses"
                         malformedfieldnumber += 1
                         malformedfieldstartindex += 14
-                        malformedfieldmessage = "License numbers must be between 3 and 13 characters long"
+                        malformedfieldmessage = ERR_MSG_LICENSE_LENGTH
 
                         ' A license cut short by the end of the line fills only part of the
                         ' buffer, so it is cleared first to drop the previous license's characters.
@@ -288,7 +288,7 @@ Namespace FileIO
                     ' Worked running total: 12 + 1 = 13, then ID type 17, license 31, date 40,
                     ' record type 42.
                     malformedfieldstartindex = 13
-                    malformedfieldmessage = "Employee ID must be between 3 and 12 characters long"
+                    malformedfieldmessage = ERR_MSG_EMPID_LENGTH
 
                     strReader.Read(empid, 0, 12)
                     Utility.ReadSpaceBetweenFields(strReader)
@@ -296,7 +296,7 @@ Namespace FileIO
                     malformedfieldname = "ID Type"
                     malformedfieldnumber += 1
                     malformedfieldstartindex += 4
-                    malformedfieldmessage = "ID Type must be 3 characters long"
+                    malformedfieldmessage = ERR_MSG_IDTYPE_LENGTH
 
                     strReader.Read(idtype, 0, 3)
                     Utility.ReadSpaceBetweenFields(strReader)
@@ -304,7 +304,7 @@ Namespace FileIO
                     malformedfieldname = "Primary License"
                     malformedfieldnumber += 1
                     malformedfieldstartindex += 14
-                    malformedfieldmessage = "License numbers must be between 3 and 13 characters long"
+                    malformedfieldmessage = ERR_MSG_LICENSE_LENGTH
 
                     strReader.Read(comp_lic_no, 0, 13)
                     Utility.ReadSpaceBetweenFields(strReader)
@@ -312,7 +312,7 @@ Namespace FileIO
                     malformedfieldname = "Preparation Date"
                     malformedfieldnumber += 1
                     malformedfieldstartindex += 9
-                    malformedfieldmessage = "Date fields must be 8 characters long"
+                    malformedfieldmessage = ERR_MSG_DATE_LENGTH
 
                     strReader.Read(rel_date, 0, 8)
                     Utility.ReadSpaceBetweenFields(strReader)
@@ -320,7 +320,7 @@ Namespace FileIO
                     malformedfieldname = "Record Type"
                     malformedfieldnumber += 1
                     malformedfieldstartindex += 2
-                    malformedfieldmessage = "RecordType must be 1 character long"
+                    malformedfieldmessage = ERR_MSG_RECTYPE_LENGTH
 
                     strReader.Read(type, 0, 1)
                     Utility.ReadSpaceBetweenFields(strReader)
@@ -352,7 +352,7 @@ Namespace FileIO
                             malformedfieldname = "First Name"
                             malformedfieldnumber += 1
                             malformedfieldstartindex += 26
-                            malformedfieldmessage = "FirstName must be < 25 characters in length"
+                            malformedfieldmessage = ERR_MSG_FNAME_LENGTH
 
                             strReader.Read(f_name, 0, 25)
                             Utility.ReadSpaceBetweenFields(strReader)
@@ -360,7 +360,7 @@ Namespace FileIO
                             malformedfieldname = "Middle Initial"
                             malformedfieldnumber += 1
                             malformedfieldstartindex += 2
-                            malformedfieldmessage = "MiddleInitial may not be more than 1 character"
+                            malformedfieldmessage = ERR_MSG_MIDDLE_INIT_LENGTH
 
                             strReader.Read(f_ini, 0, 1)
                             Utility.ReadSpaceBetweenFields(strReader)
@@ -368,7 +368,7 @@ Namespace FileIO
                             malformedfieldname = "Last Name"
                             malformedfieldnumber += 1
                             malformedfieldstartindex += 26
-                            malformedfieldmessage = "LastName must be < 25 characters in length"
+                            malformedfieldmessage = ERR_MSG_LNAME_LENGTH
 
                             strReader.Read(l_name, 0, 25)
                             Utility.ReadSpaceBetweenFields(strReader)
@@ -376,7 +376,7 @@ Namespace FileIO
                             malformedfieldname = "Sex"
                             malformedfieldnumber += 1
                             malformedfieldstartindex += 2
-                            malformedfieldmessage = "Sex field must not be > 1 character"
+                            malformedfieldmessage = ERR_MSG_SEX_LENGTH
 
                             strReader.Read(sex, 0, 1)
                             Utility.ReadSpaceBetweenFields(strReader)
@@ -384,7 +384,7 @@ Namespace FileIO
                             malformedfieldname = "Birthdate"
                             malformedfieldnumber += 1
                             malformedfieldstartindex += 9
-                            malformedfieldmessage = "Date fields must be 8 characters long"
+                            malformedfieldmessage = ERR_MSG_DATE_LENGTH
 
                             strReader.Read(dob, 0, 8)
                             Utility.ReadSpaceBetweenFields(strReader)
@@ -392,7 +392,7 @@ Namespace FileIO
                             malformedfieldname = "Monitoring Start"
                             malformedfieldnumber += 1
                             malformedfieldstartindex += 9
-                            malformedfieldmessage = "Date fields must be 8 characters long"
+                            malformedfieldmessage = ERR_MSG_DATE_LENGTH
 
                             strReader.Read(mon_start, 0, 8)
                             Utility.ReadSpaceBetweenFields(strReader)
@@ -400,7 +400,7 @@ Namespace FileIO
                             malformedfieldname = "Monitoring End"
                             malformedfieldnumber += 1
                             malformedfieldstartindex += 9
-                            malformedfieldmessage = "Date fields must be 8 characters long"
+                            malformedfieldmessage = ERR_MSG_DATE_LENGTH
 
                             strReader.Read(mon_end, 0, 8)
                             Utility.ReadSpaceBetweenFields(strReader)
@@ -408,7 +408,7 @@ Namespace FileIO
                             malformedfieldname = "Report Type"
                             malformedfieldnumber += 1
                             malformedfieldstartindex += 2
-                            malformedfieldmessage = "Report type field must not be longer than 1 character"
+                            malformedfieldmessage = ERR_MSG_REPTYPE_LENGTH
 
                             strReader.Read(rectype, 0, 1)
                             Utility.ReadSpaceBetweenFields(strReader)
@@ -416,7 +416,7 @@ Namespace FileIO
                             malformedfieldname = "Exposure Type"
                             malformedfieldnumber += 1
                             malformedfieldstartindex += 2
-                            malformedfieldmessage = "Exposure type field must not be longer than 1 character"
+                            malformedfieldmessage = ERR_MSG_EXTYPE_LENGTH
 
                             strReader.Read(exptype, 0, 1)
                             Utility.ReadSpaceBetweenFields(strReader)
@@ -429,7 +429,7 @@ Namespace FileIO
                                 malformedfieldname = "EDEX"
                                 malformedfieldnumber += 1
                                 malformedfieldstartindex += 9
-                                malformedfieldmessage = "Dosage fields may not be longer than 8 characters"
+                                malformedfieldmessage = ERR_MSG_DOSE_LENGTH
 
                                 strReader.Read(edex, 0, 8)
                                 Utility.ReadSpaceBetweenFields(strReader)
@@ -438,7 +438,7 @@ Namespace FileIO
                             malformedfieldname = "DDE"
                             malformedfieldnumber += 1
                             malformedfieldstartindex += 9
-                            malformedfieldmessage = "Dosage fields may not be longer than 8 characters"
+                            malformedfieldmessage = ERR_MSG_DOSE_LENGTH
 
                             strReader.Read(dde, 0, 8)
                             Utility.ReadSpaceBetweenFields(strReader)
@@ -446,7 +446,7 @@ Namespace FileIO
                             malformedfieldname = "LDE"
                             malformedfieldnumber += 1
                             malformedfieldstartindex += 9
-                            malformedfieldmessage = "Dosage fields may not be longer than 8 characters"
+                            malformedfieldmessage = ERR_MSG_DOSE_LENGTH
 
                             strReader.Read(lde, 0, 8)
                             Utility.ReadSpaceBetweenFields(strReader)
@@ -454,7 +454,7 @@ Namespace FileIO
                             malformedfieldname = "SDE_WB"
                             malformedfieldnumber += 1
                             malformedfieldstartindex += 9
-                            malformedfieldmessage = "Dosage fields may not be longer than 8 characters"
+                            malformedfieldmessage = ERR_MSG_DOSE_LENGTH
 
                             strReader.Read(sde_wb, 0, 8)
                             Utility.ReadSpaceBetweenFields(strReader)
@@ -462,7 +462,7 @@ Namespace FileIO
                             malformedfieldname = "SDE_ME"
                             malformedfieldnumber += 1
                             malformedfieldstartindex += 9
-                            malformedfieldmessage = "Dosage fields may not be longer than 8 characters"
+                            malformedfieldmessage = ERR_MSG_DOSE_LENGTH
 
                             strReader.Read(sde_me, 0, 8)
                             Utility.ReadSpaceBetweenFields(strReader)
@@ -470,7 +470,7 @@ Namespace FileIO
                             malformedfieldname = "CEDE"
                             malformedfieldnumber += 1
                             malformedfieldstartindex += 9
-                            malformedfieldmessage = "Dosage fields may not be longer than 8 characters"
+                            malformedfieldmessage = ERR_MSG_DOSE_LENGTH
 
                             strReader.Read(cede, 0, 8)
                             Utility.ReadSpaceBetweenFields(strReader)
@@ -478,7 +478,7 @@ Namespace FileIO
                             malformedfieldname = "CDE"
                             malformedfieldnumber += 1
                             malformedfieldstartindex += 9
-                            malformedfieldmessage = "Dosage fields may not be longer than 8 characters"
+                            malformedfieldmessage = ERR_MSG_DOSE_LENGTH
 
                             strReader.Read(cdde, 0, 8)
                             Utility.ReadSpaceBetweenFields(strReader)
@@ -486,7 +486,7 @@ Namespace FileIO
                             malformedfieldname = "TEDE"
                             malformedfieldnumber += 1
                             malformedfieldstartindex += 9
-                            malformedfieldmessage = "Dosage fields may not be longer than 8 characters"
+                            malformedfieldmessage = ERR_MSG_DOSE_LENGTH
 
                             strReader.Read(tede, 0, 8)
                             Utility.ReadSpaceBetweenFields(strReader)
@@ -494,7 +494,7 @@ Namespace FileIO
                             malformedfieldname = "TODE"
                             malformedfieldnumber += 1
                             malformedfieldstartindex += 9
-                            malformedfieldmessage = "Dosage fields may not be longer than 8 characters"
+                            malformedfieldmessage = ERR_MSG_DOSE_LENGTH
 
                             strReader.Read(tode, 0, 8)
                             Utility.ReadSpaceBetweenFields(strReader)
@@ -518,7 +518,7 @@ Namespace FileIO
                             malformedfieldname = "Radionuclide"
                             malformedfieldnumber += 1
                             malformedfieldstartindex += 10
-                            malformedfieldmessage = "Nuclide field may not be longer than 8 characters"
+                            malformedfieldmessage = ERR_MSG_NUCLIDE_LENGTH
 
                             ' Nine characters are read, so the index advances by 10.
                             strReader.Read(nuclide, 0, 9)
@@ -527,7 +527,7 @@ Namespace FileIO
                             malformedfieldname = "Class"
                             malformedfieldnumber += 1
                             malformedfieldstartindex += 2
-                            malformedfieldmessage = "Class field may not be longer than 1 character"
+                            malformedfieldmessage = ERR_MSG_CLASS_LENGTH
 
                             strReader.Read(nuclideclass, 0, 1)
                             Utility.ReadSpaceBetweenFields(strReader)
@@ -535,7 +535,7 @@ Namespace FileIO
                             malformedfieldname = "Mode"
                             malformedfieldnumber += 1
                             malformedfieldstartindex += 2
-                            malformedfieldmessage = "Mode field may not be longer than 1 character"
+                            malformedfieldmessage = ERR_MSG_MODE_LENGTH
 
                             strReader.Read(mode, 0, 1)
                             Utility.ReadSpaceBetweenFields(strReader)
@@ -543,7 +543,7 @@ Namespace FileIO
                             malformedfieldname = "Intake"
                             malformedfieldnumber += 1
                             malformedfieldstartindex += 11
-                            malformedfieldmessage = "Intake field may not be longer than 9 characters"
+                            malformedfieldmessage = ERR_MSG_INTAKE_LENGTH
 
                             strReader.Read(intake, 0, 10)
                             Utility.ReadSpaceBetweenFields(strReader)
@@ -559,7 +559,7 @@ Namespace FileIO
                             malformedfieldnumber += 1
                             ' 240 characters plus one separator.
                             malformedfieldstartindex += 241
-                            malformedfieldmessage = "Comments field may not be longer than 240 characters"
+                            malformedfieldmessage = ERR_MSG_COMMENT_LENGTH
 
                             strReader.Read(comment, 0, 240)
                             Utility.ReadSpaceBetweenFields(strReader)
@@ -572,7 +572,7 @@ Namespace FileIO
                             ' against the whole line, not one field.
                             malformedfieldnumber = 0
                             malformedfieldstartindex = 0
-                            malformedfieldmessage = String.Format("REIRView cannot read the record at line number {0} and is unable to ensure accurate validation of your file. Please contact system support.", lineNumber)
+                            malformedfieldmessage = String.Format(ERR_MSG_RECORD_FORMAT, lineNumber)
 
                             rowtoReturn = New MalformedRow(lineNumber, isRevision3, malformedfieldname, malformedfieldnumber, malformedfieldstartindex, malformedfieldmessage)
                     End Select
