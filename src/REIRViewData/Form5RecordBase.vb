@@ -82,7 +82,7 @@ Public MustInherit Class Form5RecordBase
     End Sub
     Private Sub ValidateEmployeeID_Length(sender As Object, e As Validation.CustomValidationEventArgs)
         ' Bounds are inclusive, so 3 to 12 characters pass.
-        If _employeeID.Length < 3 OrElse _employeeID.Length > 12 Then
+        If _employeeID.Length < 3 OrElse _employeeID.Length > FIELD_LEN_EMPLOYEE_ID Then
             e.IsValid = False
             e.ErrorMessage = ERR_MSG_EMPID_LENGTH
             e.LineNumber = Me.LineNumber
@@ -253,7 +253,7 @@ Public MustInherit Class Form5RecordBase
         End If
     End Sub
     Private Sub ValidatePrimaryLicense_Length(sender As Object, e As Validation.CustomValidationEventArgs)
-        If _primaryLicense.Length < 3 OrElse _primaryLicense.Length > 13 Then
+        If _primaryLicense.Length < 3 OrElse _primaryLicense.Length > FIELD_LEN_LICENSE_NOS Then
             e.ErrorMessage = ERR_MSG_LICENSE_LENGTH
             e.LineNumber = Me.LineNumber
             e.IsValid = False

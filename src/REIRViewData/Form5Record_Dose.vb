@@ -123,7 +123,7 @@ Public Class Form5Record_Dose
 
         ' The length is counted after the constructor's trimming, so a name made only of quotes
         ' and spaces has length 0 and fails.
-        If (FirstName.Length < 1) Or (FirstName.Length > 25) Then
+        If (FirstName.Length < 1) Or (FirstName.Length > FIELD_LEN_FIRST_NAME) Then
             With e
                 .IsValid = False
                 .LineNumber = LineNumber
@@ -173,7 +173,7 @@ Public Class Form5Record_Dose
 
     Private Sub ValidateLastName(sender As Object, e As CustomValidationEventArgs)
         ' The last name needs at least 2 characters, while the first name needs only 1.
-        If (LastName.Length < 2) Or (LastName.Length > 25) Then
+        If (LastName.Length < 2) Or (LastName.Length > FIELD_LEN_LAST_NAME) Then
             With e
                 .IsValid = False
                 .LineNumber = LineNumber

@@ -80,7 +80,7 @@ Public Class Header
     End Sub
     Private Sub ValidatePrimaryLicense_Length(sender As Object, e As Validation.CustomValidationEventArgs)
         ' Bounds are inclusive: 3 and 13 characters pass, while 2 and 14 fail.
-        If PrimaryLicense.Length < 3 Or PrimaryLicense.Length > 13 Then
+        If PrimaryLicense.Length < 3 Or PrimaryLicense.Length > FIELD_LEN_LICENSE_NOS Then
             e.IsValid = False
             e.LineNumber = 1
             e.ErrorMessage = ERR_MSG_LICENSE_LENGTH
@@ -162,7 +162,7 @@ Public Class Header
         End If
     End Sub
     Private Sub ValidateLicenseeName_Length(sender As Object, e As Validation.CustomValidationEventArgs)
-        If LicenseeName.Length < 3 Or LicenseeName.Length > 72 Then
+        If LicenseeName.Length < 3 Or LicenseeName.Length > FIELD_LEN_LICENSEE Then
             e.IsValid = False
             e.LineNumber = 1
             e.ErrorMessage = ERR_MSG_LICENSEE_LENGTH
@@ -188,7 +188,7 @@ Public Class Header
         End If
     End Sub
     Private Sub ValidateContact_Length(sender As Object, e As Validation.CustomValidationEventArgs)
-        If Contact.Length < 3 Or Contact.Length > 72 Then
+        If Contact.Length < 3 Or Contact.Length > FIELD_LEN_CONTACT Then
             e.IsValid = False
             e.LineNumber = 1
             e.ErrorMessage = ERR_MSG_CONTACT_LENGTH
@@ -215,7 +215,7 @@ Public Class Header
     End Sub
     Private Sub ValidatePhoneNumber_Length(sender As Object, e As Validation.CustomValidationEventArgs)
         ' The inclusive bounds count punctuation, so "(123)456-7890" is 13 characters and passes.
-        If PhoneNumber.Length < 10 Or PhoneNumber.Length > 14 Then
+        If PhoneNumber.Length < 10 Or PhoneNumber.Length > FIELD_LEN_PHONE Then
             e.IsValid = False
             e.LineNumber = 1
             e.ErrorMessage = ERR_MSG_PHONE_LENGTH
@@ -265,7 +265,7 @@ Public Class Header
             ' This steps the same way as ValidateOtherLicenses_Item, so both checks point at the
             ' same licence; change the two together.
             For Each license As String In OtherLicenses
-                If license.Length < 3 Or license.Length > 13 Then
+                If license.Length < 3 Or license.Length > FIELD_LEN_LICENSE_NOS Then
                     e.IsValid = False
                     e.LineNumber = 1
                     e.CharNumber = charNum

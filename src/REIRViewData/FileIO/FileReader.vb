@@ -108,11 +108,11 @@ Namespace FileIO
                 ' other exception propagates to ReadFile's caller.
                 Try
                     'Set up character arrays in accordance with fixed length format
-                    Dim comp_lic_no As Char() = New Char(12) {}
-                    Dim rel_date As Char() = New Char(7) {}
-                    Dim licensee_name As Char() = New Char(71) {}
-                    Dim contact As Char() = New Char(71) {}
-                    Dim phone_no As Char() = New Char(13) {}
+                    Dim comp_lic_no As Char() = New Char(FIELD_LEN_LICENSE_NOS - 1) {}
+                    Dim rel_date As Char() = New Char(FIELD_LEN_DATES - 1) {}
+                    Dim licensee_name As Char() = New Char(FIELD_LEN_LICENSEE - 1) {}
+                    Dim contact As Char() = New Char(FIELD_LEN_CONTACT - 1) {}
+                    Dim phone_no As Char() = New Char(FIELD_LEN_PHONE - 1) {}
 
 
                     malformedfieldname = "Primary license"
@@ -122,7 +122,7 @@ Namespace FileIO
                     malformedfieldstartindex = 14
                     malformedfieldmessage = ERR_MSG_LICENSE_LENGTH
 
-                    strReader.Read(comp_lic_no, 0, 13)
+                    strReader.Read(comp_lic_no, 0, FIELD_LEN_LICENSE_NOS)
                     Utility.ReadSpaceBetweenFields(strReader)
 
                     Dim dateOrRevision As Char() = New Char(7) {}
@@ -151,7 +151,7 @@ Namespace FileIO
                             Utility.ReadSpaceBetweenFields(strReader)
 
                             ' On the revision path the date is read but not checked here.
-                            strReader.Read(rel_date, 0, 8) 'Read the date field.
+                            strReader.Read(rel_date, 0, FIELD_LEN_DATES) 'Read the date field.
                         Case Else 'This is not a revision header. The dateOrRevision array should be the rel_date array
                             'Validate that the returned value is a valid date
                             Dim strResultDate As String = New String(dateOrRevision)
@@ -187,7 +187,7 @@ Namespace FileIO
                     malformedfieldstartindex += 73
                     malformedfieldmessage = ERR_MSG_LICENSEE_LENGTH
 
-                    strReader.Read(licensee_name, 0, 72)
+                    strReader.Read(licensee_name, 0, FIELD_LEN_LICENSEE)
                     Utility.ReadSpaceBetweenFields(strReader)
 
                     'Parse the contact name
@@ -196,7 +196,7 @@ Namespace FileIO
                     malformedfieldstartindex += 73
                     malformedfieldmessage = ERR_MSG_CONTACT_LENGTH
 
-                    strReader.Read(contact, 0, 72) : Utility.ReadSpaceBetweenFields(strReader)
+                    strReader.Read(contact, 0, FIELD_LEN_CONTACT) : Utility.ReadSpaceBetweenFields(strReader)
 
                     'Parse the phone number field
                     malformedfieldname = "Phone Number"
@@ -204,11 +204,11 @@ Namespace FileIO
                     malformedfieldstartindex += 15
                     malformedfieldmessage = ERR_MSG_PHONE_LENGTH
 
-                    strReader.Read(phone_no, 0, 14)
+                    strReader.Read(phone_no, 0, FIELD_LEN_PHONE)
                     Utility.ReadSpaceBetweenFields(strReader)
 
                     'set up charray for first otherLicenseNumber
-                    Dim otherLicenseNumber As Char() = New Char(12) {}
+                    Dim otherLicenseNumber As Char() = New Char(FIELD_LEN_LICENSE_NOS - 1) {}
                     Dim otherLicenseNumbers As New List(Of String)
 
                     'Loop to extract othe licenses numbers, if they exist.
@@ -221,7 +221,7 @@ Namespace FileIO
                         ' A license cut short by the end of the line fills only part of the
                         ' buffer, so it is cleared first to drop the previous license's characters.
                         Array.Clear(otherLicenseNumber, 0, otherLicenseNumber.Length)
-                        strReader.Read(otherLicenseNumber, 0, 13)
+                        strReader.Read(otherLicenseNumber, 0, FIELD_LEN_LICENSE_NOS)
 
                         'Determine if this is an extra space between records or some other whitespace
                         Dim ReadLicense As String = New String(otherLicenseNumber)
@@ -273,15 +273,15 @@ Namespace FileIO
                 ' was set.
                 Try
                     'emp_i.d. char array
-                    Dim empid As Char() = New Char(11) {}
+                    Dim empid As Char() = New Char(FIELD_LEN_EMPLOYEE_ID - 1) {}
                     'id type char array
-                    Dim idtype As Char() = New Char(2) {}
+                    Dim idtype As Char() = New Char(FIELD_LEN_ID_TYPE - 1) {}
                     'comp_lic_no char array
-                    Dim comp_lic_no As Char() = New Char(12) {}
+                    Dim comp_lic_no As Char() = New Char(FIELD_LEN_LICENSE_NOS - 1) {}
                     'Prep date char array
-                    Dim rel_date As Char() = New Char(7) {}
+                    Dim rel_date As Char() = New Char(FIELD_LEN_DATES - 1) {}
                     'Type char array D = Dose, I = Intake, C = Comment
-                    Dim type As Char() = New Char(0) {}
+                    Dim type As Char() = New Char(FIELD_LEN_RECORD_TYPE - 1) {}
 
                     malformedfieldname = "Employee ID"
                     malformedfieldnumber += 1
@@ -290,7 +290,7 @@ Namespace FileIO
                     malformedfieldstartindex = 13
                     malformedfieldmessage = ERR_MSG_EMPID_LENGTH
 
-                    strReader.Read(empid, 0, 12)
+                    strReader.Read(empid, 0, FIELD_LEN_EMPLOYEE_ID)
                     Utility.ReadSpaceBetweenFields(strReader)
 
                     malformedfieldname = "ID Type"
@@ -298,7 +298,7 @@ Namespace FileIO
                     malformedfieldstartindex += 4
                     malformedfieldmessage = ERR_MSG_IDTYPE_LENGTH
 
-                    strReader.Read(idtype, 0, 3)
+                    strReader.Read(idtype, 0, FIELD_LEN_ID_TYPE)
                     Utility.ReadSpaceBetweenFields(strReader)
 
                     malformedfieldname = "Primary License"
@@ -306,7 +306,7 @@ Namespace FileIO
                     malformedfieldstartindex += 14
                     malformedfieldmessage = ERR_MSG_LICENSE_LENGTH
 
-                    strReader.Read(comp_lic_no, 0, 13)
+                    strReader.Read(comp_lic_no, 0, FIELD_LEN_LICENSE_NOS)
                     Utility.ReadSpaceBetweenFields(strReader)
 
                     malformedfieldname = "Preparation Date"
@@ -314,7 +314,7 @@ Namespace FileIO
                     malformedfieldstartindex += 9
                     malformedfieldmessage = ERR_MSG_DATE_LENGTH
 
-                    strReader.Read(rel_date, 0, 8)
+                    strReader.Read(rel_date, 0, FIELD_LEN_DATES)
                     Utility.ReadSpaceBetweenFields(strReader)
 
                     malformedfieldname = "Record Type"
@@ -322,31 +322,31 @@ Namespace FileIO
                     malformedfieldstartindex += 2
                     malformedfieldmessage = ERR_MSG_RECTYPE_LENGTH
 
-                    strReader.Read(type, 0, 1)
+                    strReader.Read(type, 0, FIELD_LEN_RECORD_TYPE)
                     Utility.ReadSpaceBetweenFields(strReader)
 
                     'Make a new record for the appropriate record type
                     Select Case type(0)
                         Case "D"c 'This is a dose record; do...
                             'Dose Record Char Arrays
-                            Dim f_name As Char() = New Char(24) {}
-                            Dim f_ini As Char() = New Char(0) {}
-                            Dim l_name As Char() = New Char(24) {}
-                            Dim sex As Char() = New Char(0) {}
-                            Dim dob As Char() = New Char(7) {}
-                            Dim mon_start As Char() = New Char(7) {}
-                            Dim mon_end As Char() = New Char(7) {}
-                            Dim rectype As Char() = New Char(0) {}
-                            Dim exptype As Char() = New Char(0) {}
-                            Dim edex As Char() = New Char(7) {}
-                            Dim dde As Char() = New Char(7) {}
-                            Dim lde As Char() = New Char(7) {}
-                            Dim sde_wb As Char() = New Char(7) {}
-                            Dim sde_me As Char() = New Char(7) {}
-                            Dim cede As Char() = New Char(7) {}
-                            Dim cdde As Char() = New Char(7) {}
-                            Dim tede As Char() = New Char(7) {}
-                            Dim tode As Char() = New Char(7) {}
+                            Dim f_name As Char() = New Char(FIELD_LEN_FIRST_NAME - 1) {}
+                            Dim f_ini As Char() = New Char(FIELD_LEN_MIDDLE_INIT - 1) {}
+                            Dim l_name As Char() = New Char(FIELD_LEN_LAST_NAME - 1) {}
+                            Dim sex As Char() = New Char(FIELD_LEN_SEX - 1) {}
+                            Dim dob As Char() = New Char(FIELD_LEN_DATES - 1) {}
+                            Dim mon_start As Char() = New Char(FIELD_LEN_DATES - 1) {}
+                            Dim mon_end As Char() = New Char(FIELD_LEN_DATES - 1) {}
+                            Dim rectype As Char() = New Char(FIELD_LEN_REPORT_TYPE - 1) {}
+                            Dim exptype As Char() = New Char(FIELD_LEN_EXPOSURE_TYPE - 1) {}
+                            Dim edex As Char() = New Char(FIELD_LEN_DOSE - 1) {}
+                            Dim dde As Char() = New Char(FIELD_LEN_DOSE - 1) {}
+                            Dim lde As Char() = New Char(FIELD_LEN_DOSE - 1) {}
+                            Dim sde_wb As Char() = New Char(FIELD_LEN_DOSE - 1) {}
+                            Dim sde_me As Char() = New Char(FIELD_LEN_DOSE - 1) {}
+                            Dim cede As Char() = New Char(FIELD_LEN_DOSE - 1) {}
+                            Dim cdde As Char() = New Char(FIELD_LEN_DOSE - 1) {}
+                            Dim tede As Char() = New Char(FIELD_LEN_DOSE - 1) {}
+                            Dim tode As Char() = New Char(FIELD_LEN_DOSE - 1) {}
 
 
                             malformedfieldname = "First Name"
@@ -354,7 +354,7 @@ Namespace FileIO
                             malformedfieldstartindex += 26
                             malformedfieldmessage = ERR_MSG_FNAME_LENGTH
 
-                            strReader.Read(f_name, 0, 25)
+                            strReader.Read(f_name, 0, FIELD_LEN_FIRST_NAME)
                             Utility.ReadSpaceBetweenFields(strReader)
 
                             malformedfieldname = "Middle Initial"
@@ -362,7 +362,7 @@ Namespace FileIO
                             malformedfieldstartindex += 2
                             malformedfieldmessage = ERR_MSG_MIDDLE_INIT_LENGTH
 
-                            strReader.Read(f_ini, 0, 1)
+                            strReader.Read(f_ini, 0, FIELD_LEN_MIDDLE_INIT)
                             Utility.ReadSpaceBetweenFields(strReader)
 
                             malformedfieldname = "Last Name"
@@ -370,7 +370,7 @@ Namespace FileIO
                             malformedfieldstartindex += 26
                             malformedfieldmessage = ERR_MSG_LNAME_LENGTH
 
-                            strReader.Read(l_name, 0, 25)
+                            strReader.Read(l_name, 0, FIELD_LEN_LAST_NAME)
                             Utility.ReadSpaceBetweenFields(strReader)
 
                             malformedfieldname = "Sex"
@@ -378,7 +378,7 @@ Namespace FileIO
                             malformedfieldstartindex += 2
                             malformedfieldmessage = ERR_MSG_SEX_LENGTH
 
-                            strReader.Read(sex, 0, 1)
+                            strReader.Read(sex, 0, FIELD_LEN_SEX)
                             Utility.ReadSpaceBetweenFields(strReader)
 
                             malformedfieldname = "Birthdate"
@@ -386,7 +386,7 @@ Namespace FileIO
                             malformedfieldstartindex += 9
                             malformedfieldmessage = ERR_MSG_DATE_LENGTH
 
-                            strReader.Read(dob, 0, 8)
+                            strReader.Read(dob, 0, FIELD_LEN_DATES)
                             Utility.ReadSpaceBetweenFields(strReader)
 
                             malformedfieldname = "Monitoring Start"
@@ -394,7 +394,7 @@ Namespace FileIO
                             malformedfieldstartindex += 9
                             malformedfieldmessage = ERR_MSG_DATE_LENGTH
 
-                            strReader.Read(mon_start, 0, 8)
+                            strReader.Read(mon_start, 0, FIELD_LEN_DATES)
                             Utility.ReadSpaceBetweenFields(strReader)
 
                             malformedfieldname = "Monitoring End"
@@ -402,7 +402,7 @@ Namespace FileIO
                             malformedfieldstartindex += 9
                             malformedfieldmessage = ERR_MSG_DATE_LENGTH
 
-                            strReader.Read(mon_end, 0, 8)
+                            strReader.Read(mon_end, 0, FIELD_LEN_DATES)
                             Utility.ReadSpaceBetweenFields(strReader)
 
                             malformedfieldname = "Report Type"
@@ -410,7 +410,7 @@ Namespace FileIO
                             malformedfieldstartindex += 2
                             malformedfieldmessage = ERR_MSG_REPTYPE_LENGTH
 
-                            strReader.Read(rectype, 0, 1)
+                            strReader.Read(rectype, 0, FIELD_LEN_REPORT_TYPE)
                             Utility.ReadSpaceBetweenFields(strReader)
 
                             malformedfieldname = "Exposure Type"
@@ -418,7 +418,7 @@ Namespace FileIO
                             malformedfieldstartindex += 2
                             malformedfieldmessage = ERR_MSG_EXTYPE_LENGTH
 
-                            strReader.Read(exptype, 0, 1)
+                            strReader.Read(exptype, 0, FIELD_LEN_EXPOSURE_TYPE)
                             Utility.ReadSpaceBetweenFields(strReader)
 
                             ' EDEX exists only in revision-3 files. Without it, edex keeps eight
@@ -431,7 +431,7 @@ Namespace FileIO
                                 malformedfieldstartindex += 9
                                 malformedfieldmessage = ERR_MSG_DOSE_LENGTH
 
-                                strReader.Read(edex, 0, 8)
+                                strReader.Read(edex, 0, FIELD_LEN_DOSE)
                                 Utility.ReadSpaceBetweenFields(strReader)
                             End If
 
@@ -440,7 +440,7 @@ Namespace FileIO
                             malformedfieldstartindex += 9
                             malformedfieldmessage = ERR_MSG_DOSE_LENGTH
 
-                            strReader.Read(dde, 0, 8)
+                            strReader.Read(dde, 0, FIELD_LEN_DOSE)
                             Utility.ReadSpaceBetweenFields(strReader)
 
                             malformedfieldname = "LDE"
@@ -448,7 +448,7 @@ Namespace FileIO
                             malformedfieldstartindex += 9
                             malformedfieldmessage = ERR_MSG_DOSE_LENGTH
 
-                            strReader.Read(lde, 0, 8)
+                            strReader.Read(lde, 0, FIELD_LEN_DOSE)
                             Utility.ReadSpaceBetweenFields(strReader)
 
                             malformedfieldname = "SDE_WB"
@@ -456,7 +456,7 @@ Namespace FileIO
                             malformedfieldstartindex += 9
                             malformedfieldmessage = ERR_MSG_DOSE_LENGTH
 
-                            strReader.Read(sde_wb, 0, 8)
+                            strReader.Read(sde_wb, 0, FIELD_LEN_DOSE)
                             Utility.ReadSpaceBetweenFields(strReader)
 
                             malformedfieldname = "SDE_ME"
@@ -464,7 +464,7 @@ Namespace FileIO
                             malformedfieldstartindex += 9
                             malformedfieldmessage = ERR_MSG_DOSE_LENGTH
 
-                            strReader.Read(sde_me, 0, 8)
+                            strReader.Read(sde_me, 0, FIELD_LEN_DOSE)
                             Utility.ReadSpaceBetweenFields(strReader)
 
                             malformedfieldname = "CEDE"
@@ -472,7 +472,7 @@ Namespace FileIO
                             malformedfieldstartindex += 9
                             malformedfieldmessage = ERR_MSG_DOSE_LENGTH
 
-                            strReader.Read(cede, 0, 8)
+                            strReader.Read(cede, 0, FIELD_LEN_DOSE)
                             Utility.ReadSpaceBetweenFields(strReader)
 
                             malformedfieldname = "CDE"
@@ -480,7 +480,7 @@ Namespace FileIO
                             malformedfieldstartindex += 9
                             malformedfieldmessage = ERR_MSG_DOSE_LENGTH
 
-                            strReader.Read(cdde, 0, 8)
+                            strReader.Read(cdde, 0, FIELD_LEN_DOSE)
                             Utility.ReadSpaceBetweenFields(strReader)
 
                             malformedfieldname = "TEDE"
@@ -488,7 +488,7 @@ Namespace FileIO
                             malformedfieldstartindex += 9
                             malformedfieldmessage = ERR_MSG_DOSE_LENGTH
 
-                            strReader.Read(tede, 0, 8)
+                            strReader.Read(tede, 0, FIELD_LEN_DOSE)
                             Utility.ReadSpaceBetweenFields(strReader)
 
                             malformedfieldname = "TODE"
@@ -496,7 +496,7 @@ Namespace FileIO
                             malformedfieldstartindex += 9
                             malformedfieldmessage = ERR_MSG_DOSE_LENGTH
 
-                            strReader.Read(tode, 0, 8)
+                            strReader.Read(tode, 0, FIELD_LEN_DOSE)
                             Utility.ReadSpaceBetweenFields(strReader)
 
                             ' isRevision3.Value throws if the flag is Nothing. ReadFile calls
@@ -510,10 +510,10 @@ Namespace FileIO
 
                             'Intake Record Char Arrays
                             'Nuclide char arrays
-                            Dim nuclide As Char() = New Char(8) {}
-                            Dim nuclideclass As Char() = New Char(0) {}
-                            Dim mode As Char() = New Char(0) {}
-                            Dim intake As Char() = New Char(9) {}
+                            Dim nuclide As Char() = New Char(FIELD_LEN_NUCLIDE - 1) {}
+                            Dim nuclideclass As Char() = New Char(FIELD_LEN_INCLASS - 1) {}
+                            Dim mode As Char() = New Char(FIELD_LEN_MODE - 1) {}
+                            Dim intake As Char() = New Char(FIELD_LEN_INTAKE - 1) {}
 
                             malformedfieldname = "Radionuclide"
                             malformedfieldnumber += 1
@@ -521,7 +521,7 @@ Namespace FileIO
                             malformedfieldmessage = ERR_MSG_NUCLIDE_LENGTH
 
                             ' Nine characters are read, so the index advances by 10.
-                            strReader.Read(nuclide, 0, 9)
+                            strReader.Read(nuclide, 0, FIELD_LEN_NUCLIDE)
                             Utility.ReadSpaceBetweenFields(strReader)
 
                             malformedfieldname = "Class"
@@ -529,7 +529,7 @@ Namespace FileIO
                             malformedfieldstartindex += 2
                             malformedfieldmessage = ERR_MSG_CLASS_LENGTH
 
-                            strReader.Read(nuclideclass, 0, 1)
+                            strReader.Read(nuclideclass, 0, FIELD_LEN_INCLASS)
                             Utility.ReadSpaceBetweenFields(strReader)
 
                             malformedfieldname = "Mode"
@@ -537,7 +537,7 @@ Namespace FileIO
                             malformedfieldstartindex += 2
                             malformedfieldmessage = ERR_MSG_MODE_LENGTH
 
-                            strReader.Read(mode, 0, 1)
+                            strReader.Read(mode, 0, FIELD_LEN_MODE)
                             Utility.ReadSpaceBetweenFields(strReader)
 
                             malformedfieldname = "Intake"
@@ -545,7 +545,7 @@ Namespace FileIO
                             malformedfieldstartindex += 11
                             malformedfieldmessage = ERR_MSG_INTAKE_LENGTH
 
-                            strReader.Read(intake, 0, 10)
+                            strReader.Read(intake, 0, FIELD_LEN_INTAKE)
                             Utility.ReadSpaceBetweenFields(strReader)
 
                             rowtoReturn = New Form5Record_Intake(parent, lineNumber, New String(empid), New String(idtype), New String(comp_lic_no), New String(rel_date), _
@@ -553,7 +553,7 @@ Namespace FileIO
                         Case "C"c 'This is a comment record
 
                             'Comment Record Char Arrays
-                            Dim comment As Char() = New Char(239) {}
+                            Dim comment As Char() = New Char(FIELD_LEN_COMMENT - 1) {}
 
                             malformedfieldname = "Comments"
                             malformedfieldnumber += 1
@@ -561,7 +561,7 @@ Namespace FileIO
                             malformedfieldstartindex += 241
                             malformedfieldmessage = ERR_MSG_COMMENT_LENGTH
 
-                            strReader.Read(comment, 0, 240)
+                            strReader.Read(comment, 0, FIELD_LEN_COMMENT)
                             Utility.ReadSpaceBetweenFields(strReader)
 
                             rowtoReturn = New Form5Record_Comment(parent, lineNumber, New String(empid), New String(idtype), New String(comp_lic_no), New String(rel_date), New String(comment))
