@@ -35,12 +35,12 @@ Public Class Form5Record_Comment
             ' sender is this attribute, whose CharNumber was just reset to its default of 43. The
             ' index of the first non-ASCII character is added, so "ab" followed by an accented
             ' letter gives 43 + 2 = 45.
-            Dim cn As Integer = sender.CharNumber
+            Dim charNum As Integer = sender.CharNumber
             Dim nonAsciiChar As Char = Comment.First(Function(c) AscW(c) > 127)
             If nonAsciiChar <> ControlChars.NullChar Then
-                cn += Comment.IndexOf(nonAsciiChar)
+                charNum += Comment.IndexOf(nonAsciiChar)
             End If
-            e.CharNumber = cn
+            e.CharNumber = charNum
             e.IsValid = False
             e.PII = EmployeeID
             e.PII_Type = ID_Type

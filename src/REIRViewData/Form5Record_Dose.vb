@@ -1206,8 +1206,6 @@ Public Class Form5Record_Dose
         ' Only runs when CEDE is a number above zero. ND, NR and zero pass here and are handled by
         ' ValidateIntakeHasCEDE.
         If IsDecimalNumber(CEDE) AndAlso (CDec(CEDE) > 0) Then
-            Dim intakeFound As Boolean = False
-            Dim intakeLineNbr As Integer = 0
             ' Cast(Of Form5Record_Intake) throws InvalidCastException if any record reporting type
             ' "I" is not that class. The whole file is scanned on every call, so the cost grows
             ' with file size times the number of dose records.
@@ -1217,13 +1215,11 @@ Public Class Form5Record_Dose
             Dim license As String = Me.PrimaryLicense
             ' A match needs exact equality on all three keys. Only existence matters, so the first
             ' match is enough.
-            Dim dupeIntake = intakes.FirstOrDefault(Function(i) i.EmployeeID = empID AndAlso i.ID_Type = idType AndAlso i.PrimaryLicense = license)
-            If dupeIntake Is Nothing Then
-                intakeLineNbr = Me.LineNumber
-                intakeFound = True
+            Dim matchingIntake = intakes.FirstOrDefault(Function(i) i.EmployeeID = empID AndAlso i.ID_Type = idType AndAlso i.PrimaryLicense = license)
+            If matchingIntake Is Nothing Then
                 With e
                     .IsValid = False
-                    .LineNumber = intakeLineNbr
+                    .LineNumber = LineNumber
                     .ErrorMessage = ERR_MSG_CEDE_NO_INTAKE
                     .PII = EmployeeID
                     .PII_Type = ID_Type
@@ -1244,19 +1240,15 @@ Public Class Form5Record_Dose
         ' InvalidCastException. Together the two checks require a matching intake record exactly
         ' when CEDE > 0.
         If Not (IsDecimalNumber(CEDE)) OrElse (CDbl(CEDE) <= 0) Then
-            Dim intakeFound As Boolean = False
-            Dim intakeLineNbr As Integer = 0
             Dim intakes = (From r In Me.ParentFile.Form5Records Where r.RecordType = "I").Cast(Of Form5Record_Intake)()
             Dim empID As String = Me.EmployeeID
             Dim idType As String = Me.ID_Type
             Dim license As String = Me.PrimaryLicense
-            Dim dupeIntake = intakes.FirstOrDefault(Function(i) i.EmployeeID = empID AndAlso i.ID_Type = idType AndAlso i.PrimaryLicense = license)
-            If dupeIntake IsNot Nothing Then
-                intakeFound = True
-                intakeLineNbr = Me.LineNumber
+            Dim matchingIntake = intakes.FirstOrDefault(Function(i) i.EmployeeID = empID AndAlso i.ID_Type = idType AndAlso i.PrimaryLicense = license)
+            If matchingIntake IsNot Nothing Then
                 With e
                     .IsValid = False
-                    .LineNumber = intakeLineNbr
+                    .LineNumber = LineNumber
                     .ErrorMessage = ERR_MSG_INTAKE_NO_CEDE
                     .PII = EmployeeID
                     .PII_Type = ID_Type
@@ -1451,11 +1443,11 @@ Public Class Form5Record_Dose
                 ' 0.2 equals 0.3 and the inequality test is exact. Trailing zeros do not matter:
                 ' "1.20" equals "1.2". Example: EDEX 1.2, CEDE ND and TEDE 1.2 passes. TEDE ND
                 ' with EDEX 1.2 compares 0 against 1.2 and fails.
-                Dim n1 As Decimal = CDec(If(IsDecimalNumber(TEDE), TEDE, 0))
-                Dim n2 As Decimal = CDec(If(IsDecimalNumber(EDEX), EDEX, 0))
-                Dim n3 As Decimal = CDec(If(IsDecimalNumber(CEDE), CEDE, 0))
-                Dim sum As Decimal = (n2 + n3)
-                If n1 <> sum Then
+                Dim tedeValue As Decimal = CDec(If(IsDecimalNumber(TEDE), TEDE, 0))
+                Dim edexValue As Decimal = CDec(If(IsDecimalNumber(EDEX), EDEX, 0))
+                Dim cedeValue As Decimal = CDec(If(IsDecimalNumber(CEDE), CEDE, 0))
+                Dim sum As Decimal = (edexValue + cedeValue)
+                If tedeValue <> sum Then
                     With e
                         .IsValid = False
                         .LineNumber = LineNumber
@@ -1477,11 +1469,11 @@ Public Class Form5Record_Dose
             ' Same precedence as the EDEX variant, with DDE in place of EDEX. A numeric TEDE is
             ' always summed, and TEDE ND/NR is summed only when DDE or CEDE is numeric.
             If (IsDecimalNumber(TEDE)) OrElse ((TEDE = "ND") Or (TEDE = "NR")) And ((IsDecimalNumber(DDE)) OrElse (IsDecimalNumber(CEDE))) Then
-                Dim n1 As Decimal = CDec(If(IsDecimalNumber(TEDE), TEDE, 0))
-                Dim n2 As Decimal = CDec(If(IsDecimalNumber(DDE), DDE, 0))
-                Dim n3 As Decimal = CDec(If(IsDecimalNumber(CEDE), CEDE, 0))
-                Dim sum As Decimal = (n2 + n3)
-                If n1 <> sum Then
+                Dim tedeValue As Decimal = CDec(If(IsDecimalNumber(TEDE), TEDE, 0))
+                Dim ddeValue As Decimal = CDec(If(IsDecimalNumber(DDE), DDE, 0))
+                Dim cedeValue As Decimal = CDec(If(IsDecimalNumber(CEDE), CEDE, 0))
+                Dim sum As Decimal = (ddeValue + cedeValue)
+                If tedeValue <> sum Then
                     With e
                         .IsValid = False
                         .LineNumber = LineNumber
@@ -1801,11 +1793,11 @@ Public Class Form5Record_Dose
         ' IsEDEX_Record. A TODE of NC is neither numeric nor ND/NR, so it never enters the sum.
         ' Example: TODE 2 with DDE ND and CDE ND sums to 0 and fails.
         If (IsDecimalNumber(TODE)) OrElse ((TODE = "ND") Or (TODE = "NR")) And ((IsDecimalNumber(DDE)) OrElse (IsDecimalNumber(CDE))) Then
-            Dim n1 As Decimal = CDec(If(IsDecimalNumber(TODE), TODE, 0))
-            Dim n2 As Decimal = CDec(If(IsDecimalNumber(DDE), DDE, 0))
-            Dim n3 As Decimal = CDec(If(IsDecimalNumber(CDE), CDE, 0))
-            Dim sum As Decimal = (n2 + n3)
-            If n1 <> sum Then
+            Dim todeValue As Decimal = CDec(If(IsDecimalNumber(TODE), TODE, 0))
+            Dim ddeValue As Decimal = CDec(If(IsDecimalNumber(DDE), DDE, 0))
+            Dim cdeValue As Decimal = CDec(If(IsDecimalNumber(CDE), CDE, 0))
+            Dim sum As Decimal = (ddeValue + cdeValue)
+            If todeValue <> sum Then
                 ' LineNumber is set before the With block, which gives the same result as in the
                 ' other handlers.
                 e.LineNumber = LineNumber

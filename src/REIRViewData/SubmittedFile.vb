@@ -166,10 +166,10 @@ Public Class SubmittedFile
         ' into January of the next year.
         If doseRecords.Count > 0 Then
             'If any Dose record within the file falls outside the expected monitoring period, flag an error
-            Dim allDoseRecords_OutsideMonitoringPeriod As Boolean = doseRecords.Any(Function(d) Utility.IsDateOutsideRange(New Date(MonitoringYear, 1, 1), New Date(MonitoringYear + 1, 1, 31), d.MonitoringStartDate)) OrElse _
+            Dim anyDoseRecord_OutsideMonitoringPeriod As Boolean = doseRecords.Any(Function(d) Utility.IsDateOutsideRange(New Date(MonitoringYear, 1, 1), New Date(MonitoringYear + 1, 1, 31), d.MonitoringStartDate)) OrElse _
                                                                     doseRecords.Any(Function(d) Utility.IsDateOutsideRange(New Date(MonitoringYear, 1, 1), New Date(MonitoringYear + 1, 1, 31), d.MonitoringEndDate))
 
-            If allDoseRecords_OutsideMonitoringPeriod Then
+            If anyDoseRecord_OutsideMonitoringPeriod Then
                 e.IsValid = False
                 ' The error belongs to the file as a whole, so no row's line number is given.
                 e.LineNumber = 0
@@ -208,13 +208,13 @@ Public Class SubmittedFile
             ' too and then rejected by sameIdentifiers.
             For i As Integer = 0 To duplicateRecords.Count - 1
                 For j As Integer = i + 1 To duplicateRecords.Count - 1
-                    Dim empId1 As String = DirectCast(duplicateRecords.Item(i), Form5Record_Dose).EmployeeID
-                    Dim pt1 As String = DirectCast(duplicateRecords.Item(i), Form5Record_Dose).ID_Type
-                    Dim lc1 As String = DirectCast(duplicateRecords.Item(i), Form5Record_Dose).PrimaryLicense
+                    Dim empId1 As String = duplicateRecords.Item(i).EmployeeID
+                    Dim pt1 As String = duplicateRecords.Item(i).ID_Type
+                    Dim lc1 As String = duplicateRecords.Item(i).PrimaryLicense
 
-                    Dim empId2 As String = DirectCast(duplicateRecords.Item(j), Form5Record_Dose).EmployeeID
-                    Dim pt2 As String = DirectCast(duplicateRecords.Item(j), Form5Record_Dose).ID_Type
-                    Dim lc2 As String = DirectCast(duplicateRecords.Item(j), Form5Record_Dose).PrimaryLicense
+                    Dim empId2 As String = duplicateRecords.Item(j).EmployeeID
+                    Dim pt2 As String = duplicateRecords.Item(j).ID_Type
+                    Dim lc2 As String = duplicateRecords.Item(j).PrimaryLicense
 
                     ' String.Equals treats two Nothing values as equal, so records missing the
                     ' same field still match.
@@ -222,15 +222,15 @@ Public Class SubmittedFile
 
                     Dim ms1 As Date = DirectCast(duplicateRecords.Item(i), Form5Record_Dose).MonitoringStartDate
                     Dim me1 As Date = DirectCast(duplicateRecords.Item(i), Form5Record_Dose).MonitoringEndDate
-                    Dim solarTrans_me1 As Date = DateAdd(DateInterval.Day, 1, me1)
+                    Dim dayAfter_me1 As Date = DateAdd(DateInterval.Day, 1, me1)
                     Dim ms2 As Date = DirectCast(duplicateRecords.Item(j), Form5Record_Dose).MonitoringStartDate
                     Dim me2 As Date = DirectCast(duplicateRecords.Item(j), Form5Record_Dose).MonitoringEndDate
-                    Dim solarTrans_me2 As Date = DateAdd(DateInterval.Day, 1, me2)
+                    Dim dayAfter_me2 As Date = DateAdd(DateInterval.Day, 1, me2)
                     ' Periods include both their days. Adding a day to each end date widens the
                     ' overlap test, so a period starting the day after the other ends also
                     ' matches: 2012-01-01 to 2012-06-30 paired with a period starting 2012-07-01
                     ' is flagged.
-                    Dim contiguousMonitoringDates As Boolean = (ms1 <= solarTrans_me2 And solarTrans_me1 >= ms2)
+                    Dim contiguousMonitoringDates As Boolean = (ms1 <= dayAfter_me2 And dayAfter_me1 >= ms2)
                     ' Excludes pairs that overlap, even by one shared day, since
                     ' ValidateForm5Record_MultipleDosesOverlap reports those.
                     Dim notOverlappingMonitoringDates As Boolean = Not (ms1 <= me2 And me1 >= ms2)
@@ -283,13 +283,13 @@ Public Class SubmittedFile
         If duplicateRecords.Count > 1 Then
             For i As Integer = 0 To duplicateRecords.Count - 1
                 For j As Integer = i + 1 To duplicateRecords.Count - 1
-                    Dim empId1 As String = DirectCast(duplicateRecords.Item(i), Form5Record_Dose).EmployeeID
-                    Dim pt1 As String = DirectCast(duplicateRecords.Item(i), Form5Record_Dose).ID_Type
-                    Dim lc1 As String = DirectCast(duplicateRecords.Item(i), Form5Record_Dose).PrimaryLicense
+                    Dim empId1 As String = duplicateRecords.Item(i).EmployeeID
+                    Dim pt1 As String = duplicateRecords.Item(i).ID_Type
+                    Dim lc1 As String = duplicateRecords.Item(i).PrimaryLicense
 
-                    Dim empId2 As String = DirectCast(duplicateRecords.Item(j), Form5Record_Dose).EmployeeID
-                    Dim pt2 As String = DirectCast(duplicateRecords.Item(j), Form5Record_Dose).ID_Type
-                    Dim lc2 As String = DirectCast(duplicateRecords.Item(j), Form5Record_Dose).PrimaryLicense
+                    Dim empId2 As String = duplicateRecords.Item(j).EmployeeID
+                    Dim pt2 As String = duplicateRecords.Item(j).ID_Type
+                    Dim lc2 As String = duplicateRecords.Item(j).PrimaryLicense
 
                     Dim sameIdentifiers As Boolean = String.Equals(empId1, empId2) And String.Equals(pt1, pt2) And String.Equals(lc1, lc2)
 

@@ -336,7 +336,7 @@ Namespace FileIO
                             Dim dob As Char() = New Char(FIELD_LEN_DATES - 1) {}
                             Dim mon_start As Char() = New Char(FIELD_LEN_DATES - 1) {}
                             Dim mon_end As Char() = New Char(FIELD_LEN_DATES - 1) {}
-                            Dim rectype As Char() = New Char(FIELD_LEN_REPORT_TYPE - 1) {}
+                            Dim reptype As Char() = New Char(FIELD_LEN_REPORT_TYPE - 1) {}
                             Dim exptype As Char() = New Char(FIELD_LEN_EXPOSURE_TYPE - 1) {}
                             Dim edex As Char() = New Char(FIELD_LEN_DOSE - 1) {}
                             Dim dde As Char() = New Char(FIELD_LEN_DOSE - 1) {}
@@ -344,7 +344,7 @@ Namespace FileIO
                             Dim sde_wb As Char() = New Char(FIELD_LEN_DOSE - 1) {}
                             Dim sde_me As Char() = New Char(FIELD_LEN_DOSE - 1) {}
                             Dim cede As Char() = New Char(FIELD_LEN_DOSE - 1) {}
-                            Dim cdde As Char() = New Char(FIELD_LEN_DOSE - 1) {}
+                            Dim cde As Char() = New Char(FIELD_LEN_DOSE - 1) {}
                             Dim tede As Char() = New Char(FIELD_LEN_DOSE - 1) {}
                             Dim tode As Char() = New Char(FIELD_LEN_DOSE - 1) {}
 
@@ -410,7 +410,7 @@ Namespace FileIO
                             malformedfieldstartindex += 2
                             malformedfieldmessage = ERR_MSG_REPTYPE_LENGTH
 
-                            strReader.Read(rectype, 0, FIELD_LEN_REPORT_TYPE)
+                            strReader.Read(reptype, 0, FIELD_LEN_REPORT_TYPE)
                             Utility.ReadSpaceBetweenFields(strReader)
 
                             malformedfieldname = "Exposure Type"
@@ -480,7 +480,7 @@ Namespace FileIO
                             malformedfieldstartindex += 9
                             malformedfieldmessage = ERR_MSG_DOSE_LENGTH
 
-                            strReader.Read(cdde, 0, FIELD_LEN_DOSE)
+                            strReader.Read(cde, 0, FIELD_LEN_DOSE)
                             Utility.ReadSpaceBetweenFields(strReader)
 
                             malformedfieldname = "TEDE"
@@ -503,8 +503,8 @@ Namespace FileIO
                             ' GetRecord only after checking HasValue, so it always has a value
                             ' here.
                             rowtoReturn = New Form5Record_Dose(parent, lineNumber, New String(empid), New String(idtype), New String(comp_lic_no), New String(rel_date), New String(f_name), New String(f_ini), _
-                                                               New String(l_name), New String(sex), New String(dob), New String(mon_start), New String(mon_end), New String(rectype), New String(exptype), isRevision3.Value, _
-                                                               New String(edex), New String(dde), New String(lde), New String(sde_wb), New String(sde_me), New String(cede), New String(cdde), New String(tede), New String(tode))
+                                                               New String(l_name), New String(sex), New String(dob), New String(mon_start), New String(mon_end), New String(reptype), New String(exptype), isRevision3.Value, _
+                                                               New String(edex), New String(dde), New String(lde), New String(sde_wb), New String(sde_me), New String(cede), New String(cde), New String(tede), New String(tode))
 
                         Case "I"c 'this is an Intake record
 

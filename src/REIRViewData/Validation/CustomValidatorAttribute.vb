@@ -181,8 +181,7 @@ Public NotInheritable Class CustomValidatorAttribute
 
     Private Function EvaluateIsValid() As Boolean
         ' Get appropriate method instance based on class type & method name
-        Dim d As [Delegate] = [Delegate].CreateDelegate(GetType(EventHandler(Of CustomValidationEventArgs)), PropertyToValidate.Target, ValidationMethod)
-        Dim MethodToRun As EventHandler(Of CustomValidationEventArgs) = TryCast(d, EventHandler(Of CustomValidationEventArgs))
+        Dim MethodToRun As EventHandler(Of CustomValidationEventArgs) = TryCast([Delegate].CreateDelegate(GetType(EventHandler(Of CustomValidationEventArgs)), PropertyToValidate.Target, ValidationMethod), EventHandler(Of CustomValidationEventArgs))
 
         ' reset the char number to the default char number value
         CharNumber = CharNumberDefault
